@@ -6,6 +6,15 @@ Friend Structure olioTemp
  Friend Property Valore As String
  Friend Property CampoChiave As String
  Friend Property Ordine As Long
+
+ ' descrizione is the label row (id 100) of dtmdata, valore the value row (id 101) of the same form_id.
+ Friend Sub New(descrizione As XElement, valore As XElement)
+  ID = descrizione.@form_id
+  Desc = descrizione.@testo
+  Me.Valore = valore.@testo
+  CampoChiave = descrizione.@campo_chiave
+  Ordine = CLng(descrizione.@ordine)
+ End Sub
 End Structure
 
 Friend Class comparerXElementFromTagdata
