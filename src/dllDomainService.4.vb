@@ -659,7 +659,7 @@ Partial Public Class dllDomainService
             Dim ParamRicercaVeicoli As New ParamVehicleByIds2()
             ParamRicercaVeicoli.Axles = False
             ParamRicercaVeicoli.Cabs = False
-            ParamRicercaVeicoli.CarIds = If(lCarIds Is Nothing, Nothing, lCarIds.Cast(Of Integer?).ToArray())
+            ParamRicercaVeicoli.CarIds = If(lCarIds Is Nothing, Nothing, lCarIds.Select(Function(id) CType(CInt(id), Integer?)).ToArray())
             ParamRicercaVeicoli.CountryGroupFlag = False
             ParamRicercaVeicoli.CountryUserSetting = "IT"
             ParamRicercaVeicoli.MotorCodes = True
