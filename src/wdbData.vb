@@ -13,6 +13,7 @@ Public Class wdbData
 #Region "Dichiarazioni Globali"
 
  Const BASEURL As String = "http://webapi.wdbdata.net/v1/ralvaria"
+ Private Shared ReadOnly urlBase As String = If(System.Configuration.ConfigurationManager.AppSettings("WdbBaseUrl"), BASEURL)
  Const APPKEY As String = "00000000-0000-0000-0000-000000000000"
  Const PREFIX As String = "RALVARIA-WDB-"
  ' Specs in base64
@@ -105,7 +106,7 @@ Public Class wdbData
    Dim strUserInfo As String = xeUserInfo.ToString(SaveOptions.DisableFormatting)
    Dim KeyID As String = New Guid(APPKEY).GetHashCode().ToString()
    Dim E As String = HEX(AESCrypt(APPKEY, strUserInfo, True))
-   Dim url As String = "http://webapi.wdbdata.net/v1/ralvaria/auth/gettoken?keyid=" & KeyID & "&userinfo=" & E  ' HEX
+   Dim url As String = urlBase & "/auth/gettoken?keyid=" & KeyID & "&userinfo=" & E  ' HEX
    Dim HTTPReq As WebRequest = WebRequest.Create(url)
    Dim respC As String = wdbData.ReadContent(HTTPReq.GetResponse())
    ' rimuove quotes(")
@@ -126,7 +127,7 @@ Public Class wdbData
    ' tokenWDB lo leggiamo necessariamente con la GET .... in questo modo si va a capo all'errore 504 e rigenera anche il token
    ' .... in caso di errore bisogna NECESSARIAMENTE riprovare ottenendo un potenzialmente NUOVO token ! ....
    If tokenWDB <> "" Then
-    Dim url As String = "http://webapi.wdbdata.net/v1/ralvaria/" & tokenWDB & "/" & urlResource
+    Dim url As String = urlBase & "/" & tokenWDB & "/" & urlResource
     Dim HTTPReq As WebRequest = WebRequest.Create(url)
     Using reader As New StreamReader(HTTPReq.GetResponse().GetResponseStream())
      Return reader.ReadToEnd()

@@ -1,0 +1,7 @@
+<!-- Wdb stand-in data: parts (TAGLIANDO2) of service 1 of car 1002. -->
+<tables>
+  <table Table="TAGLIANDO2">
+    <row enabled="True" rife_id_art="201" rife_id_tagliando="1" />
+    <row enabled="True" rife_id_art="202" rife_id_tagliando="1" />
+  </table>
+</tables>
