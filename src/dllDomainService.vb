@@ -235,8 +235,8 @@ Partial Public Class dllDomainService
         Try
             Dim path As String = ""
             checkservice(ul)
-            path = HttpContext.Current.Server.MapPath("")
-            path = path.Remove(path.LastIndexOf("\Services"), 9)
+            path = HttpContext.Current.Server.MapPath(".")
+            path = path.Remove(path.LastIndexOf(IO.Path.DirectorySeparatorChar & "Services"), 9)
             Dim diImmagini As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path & "\Immagini")
             For Each fi As System.IO.FileInfo In diImmagini.GetFiles()
                 reshtml.Add(fi.Name, "Immagini")
