@@ -1,24 +1,11 @@
-Imports System.Configuration
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
-
-''' <summary>The service schedule jobs, against the Wdb stand-in started here on a free port.</summary>
+''' <summary>The service schedule jobs, against the Wdb stand-in started here on the port that tests/app.config names.</summary>
 Public Class ScheduleTests
-    Private Shared ReadOnly Prefix As String
+    ' The address that tests/app.config gives wdbData as its WdbBaseUrl.
+    Private Const Prefix As String = "http://127.0.0.1:8093/"
     Private ReadOnly ul As utente_loggato = Login()
     Private ReadOnly svc As New dllDomainService()
 
     Shared Sub New()
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Prefix = $"http://127.0.0.1:{CType(l.LocalEndpoint, IPEndPoint).Port}/"
-        l.Stop()
-        ' Under dotnet test the settings are the test host's, loaded once at its start; on Mono the
-        ' AppSettings collection is rebuilt read-only from that loaded configuration, so the key goes there.
-        Dim system = GetType(ConfigurationManager).GetProperty("ConfigurationSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim config = CType(system.GetType().GetProperty("Configuration", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(system), Configuration)
-        config.AppSettings.Settings.Add("WdbBaseUrl", Prefix & "v1/ralvaria")
         WdbServer.Start(Prefix)
     End Sub
 

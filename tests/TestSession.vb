@@ -7,6 +7,9 @@ Imports System.Threading
 Public Module TestSession
     Public Function Login(Optional user As String = "mario@officina") As utente_loggato
         Thread.CurrentThread.CurrentCulture = New CultureInfo("it-IT")
+        ' wdbData reads its settings (app.config) before a test gives System.Web a request: on Mono the
+        ' first HttpContext turns the configuration into the web one, which lacks them.
+        Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(wdbData).TypeHandle)
         Assert.True(dllDomainService.AddAbsoluteUser(user, "segreta", True))
         Dim ul As New utente_loggato With {.userinfo = user, .token = Guid.NewGuid().ToString(), .gruppo = "officine"}
         utenti_loggati.clearOlds(user, True, False, False)
