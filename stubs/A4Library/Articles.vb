@@ -166,11 +166,10 @@ Namespace A4Library
 
         ''' <summary>Make, model and type names of the car from the "vehicles" section; Nothing for a car not there.</summary>
         Private Shared Function CarNames(car As String) As String()
-            Dim v = Catalogue.Rows("vehicles")
-            Return (From c In v Where c.Name = "car" AndAlso c.@id = car
-                    From m In v Where m.Name = "model" AndAlso m.@id = c.@modId
-                    From k In v Where k.Name = "make" AndAlso k.@id = m.@manuId
-                    Select {k.@name, m.@name, c.@name}).FirstOrDefault()
+            Dim c = VehicleRows("car").FirstOrDefault(Function(r) r.@id = car)
+            If c Is Nothing Then Return Nothing
+            Dim m = ModelOf(c)
+            Return {MakeName(m), m.@name, c.@name}
         End Function
 
         Public Function GetArticleLinkedAllLinkingTargetsByIds3(p As ParamArticleLinkedAllLinkingTargetsByIds2) As List(Of A4ArticleLinkedAllLinkingTargetsByIds)

@@ -23,6 +23,10 @@ Namespace A4Library
             Return CLng(ModelOf(car).@manuId)
         End Function
 
+        Private Shared Function MakeName(model As XElement) As String
+            Return VehicleRows("make").First(Function(k) k.@id = model.@manuId).@name
+        End Function
+
         Public Function GetManufacturers(p As ParamVehicleManufacturers3) As Dictionary(Of Long, String)
             Dim makes = Cars(p.LinkingTargetType, p.CountriesCarSelection).Select(AddressOf MakeOf).ToList()
             Return VehicleRows("make").Where(Function(m) makes.Contains(CLng(m.@id))).ToDictionary(Function(m) CLng(m.@id), Function(m) m.@name)
@@ -52,7 +56,7 @@ Namespace A4Library
                 If p.VehicleDetails2 Then
                     Dim m = ModelOf(c)
                     v.ManuId = CLng(m.@manuId) : v.ModId = CLng(m.@id) : v.ModelName = m.@name : v.TypeName = c.@name
-                    v.ManuName = VehicleRows("make").First(Function(k) k.@id = m.@manuId).@name
+                    v.ManuName = MakeName(m)
                     v.PowerKW = CInt(c.@kw) : v.PowerHP = CInt(c.@hp)
                     v.YearOfConstrFrom = CInt(c.@from) : v.YearOfConstrTo = CInt(c.@to)
                 End If
