@@ -40,6 +40,17 @@ Public Class SessionTests
         End Using
     End Sub
 
+    ' Over the site: a parameter that is an array of numbers reaches the operation.
+    <Fact>
+    Public Sub VehicleDetailsForCsvOverTheSite()
+        Using wc As New System.Net.WebClient()
+            Dim token = wc.UploadString(Site & "Login", "{""user"":""mario@officina"",""password"":""segreta"",""group"":""officine""}").Trim(""""c)
+            Dim cars = CType(New DataContractJsonSerializer(GetType(List(Of A4VehiclesByIds))).ReadObject(New IO.MemoryStream(wc.UploadData(Site & "Services/dllDomainService.svc/GetDettagliVeicoloPerCSV",
+                Text.Encoding.UTF8.GetBytes("{""lCarIds"":[10001,10002],""ul"":{""userinfo"":""mario@officina"",""token"":""" & token & """}}")))), List(Of A4VehiclesByIds))
+            Assert.Equal({"10001 1.2 60", "10002 1.2 16V 80"}, cars.Select(Function(c) c.CarId & " " & c.TypeName))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub VehicleSelected()
         Dim ul = Login()

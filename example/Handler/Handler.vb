@@ -40,8 +40,9 @@ Public Class Handler
         Dim values As New List(Of Object)
         For Each p As ParameterInfo In m.GetParameters()
             Dim x As XElement = args.Element(p.Name)
-            If x IsNot Nothing Then x.Name = "root"
-            values.Add(If(x Is Nothing, Nothing, New DataContractJsonSerializer(p.ParameterType).ReadObject(x.CreateReader())))
+            Dim json As New IO.MemoryStream(), writer As XmlDictionaryWriter = JsonReaderWriterFactory.CreateJsonWriter(json)
+            If x IsNot Nothing Then x.Name = "root" : x.WriteTo(writer) : writer.Flush() : json.Position = 0
+            values.Add(If(x Is Nothing, Nothing, New DataContractJsonSerializer(p.ParameterType).ReadObject(json)))
         Next
         Write(context, m.ReturnType, m.Invoke(New dllDomainService(), values.ToArray()))
     End Sub
