@@ -31,7 +31,7 @@ Partial Public Class dllDomainService
             Dim objParametriDirectById2 As New ParamDirectArticlesByIds2
             ' Details are loaded for the ids in lIdsPass, while the linked vehicles below are
             ' loaded for ArticleIdPass alone.
-            objParametriDirectById2.ArticleId = If(lIdsPass Is Nothing, Nothing, (From n In lIdsPass Select CType(CInt(n), Integer?)).ToArray())
+            objParametriDirectById2.ArticleId = If(lIdsPass Is Nothing, Nothing, lIdsPass.Select(Function(id) New Integer?(CInt(id))).ToArray())
             objParametriDirectById2.Attributs = True
             objParametriDirectById2.Documents = True
             objParametriDirectById2.DocumentsData = True
@@ -659,7 +659,7 @@ Partial Public Class dllDomainService
             Dim ParamRicercaVeicoli As New ParamVehicleByIds2()
             ParamRicercaVeicoli.Axles = False
             ParamRicercaVeicoli.Cabs = False
-            ParamRicercaVeicoli.CarIds = If(lCarIds Is Nothing, Nothing, lCarIds.Select(Function(id) CType(CInt(id), Integer?)).ToArray())
+            ParamRicercaVeicoli.CarIds = If(lCarIds Is Nothing, Nothing, lCarIds.Select(Function(id) New Integer?(CInt(id))).ToArray())
             ParamRicercaVeicoli.CountryGroupFlag = False
             ParamRicercaVeicoli.CountryUserSetting = "IT"
             ParamRicercaVeicoli.MotorCodes = True

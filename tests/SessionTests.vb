@@ -27,28 +27,31 @@ Public Class SessionTests
         Assert.False(dllDomainService.AddAbsoluteUser("mario", "segreta", True))
     End Sub
 
-    ' Over the site that example/start.sh starts: the files of its image folders; nothing for a wrong token.
+    ' Posts JSON to the site that example/start.sh starts and reads the JSON answer.
+    Private Shared Function Post(Of T)(path As String, json As String) As T
+        Using wc As New System.Net.WebClient()
+            Return CType(New DataContractJsonSerializer(GetType(T)).ReadObject(New IO.MemoryStream(wc.UploadData(Site & path, Text.Encoding.UTF8.GetBytes(json)))), T)
+        End Using
+    End Function
+
+    Private Shared Function SiteToken() As String
+        Return Post(Of String)("Login", "{""user"":""mario@officina"",""password"":""segreta"",""group"":""officine""}")
+    End Function
+
+    ' Over the site: the files of its image folders; nothing for a wrong token.
     <Fact>
     Public Sub ResourcesList()
-        Using wc As New System.Net.WebClient()
-            Dim token = wc.UploadString(Site & "Login", "{""user"":""mario@officina"",""password"":""segreta"",""group"":""officine""}").Trim(""""c)
-            Dim list = Function(t As String) CType(New DataContractJsonSerializer(GetType(Dictionary(Of String, String))).ReadObject(New IO.MemoryStream(wc.UploadData(Site & "Services/dllDomainService.svc/GetResourcesList",
-                Text.Encoding.UTF8.GetBytes("{""ul"":{""userinfo"":""mario@officina"",""token"":""" & t & """}}")))), Dictionary(Of String, String))
-            Dim files = From d In {"Immagini", "ImgAlbero", "ImgFornAM"}, f In IO.Directory.GetFiles("../../../../example/" & d) Select New KeyValuePair(Of String, String)(IO.Path.GetFileName(f), d)
-            Assert.Equal(files.OrderBy(Function(p) p.Key), list(token).OrderBy(Function(p) p.Key))
-            Assert.Empty(list("scaduto"))
-        End Using
+        Dim list = Function(t As String) Post(Of Dictionary(Of String, String))("Services/dllDomainService.svc/GetResourcesList", "{""ul"":{""userinfo"":""mario@officina"",""token"":""" & t & """}}")
+        Dim files = From d In {"Immagini", "ImgAlbero", "ImgFornAM"}, f In IO.Directory.GetFiles("../../../../example/" & d) Select New KeyValuePair(Of String, String)(IO.Path.GetFileName(f), d)
+        Assert.Equal(files.OrderBy(Function(p) p.Key), list(SiteToken()).OrderBy(Function(p) p.Key))
+        Assert.Empty(list("scaduto"))
     End Sub
 
     ' Over the site: a parameter that is an array of numbers reaches the operation.
     <Fact>
     Public Sub VehicleDetailsForCsvOverTheSite()
-        Using wc As New System.Net.WebClient()
-            Dim token = wc.UploadString(Site & "Login", "{""user"":""mario@officina"",""password"":""segreta"",""group"":""officine""}").Trim(""""c)
-            Dim cars = CType(New DataContractJsonSerializer(GetType(List(Of A4VehiclesByIds))).ReadObject(New IO.MemoryStream(wc.UploadData(Site & "Services/dllDomainService.svc/GetDettagliVeicoloPerCSV",
-                Text.Encoding.UTF8.GetBytes("{""lCarIds"":[10001,10002],""ul"":{""userinfo"":""mario@officina"",""token"":""" & token & """}}")))), List(Of A4VehiclesByIds))
-            Assert.Equal({"10001 1.2 60", "10002 1.2 16V 80"}, cars.Select(Function(c) c.CarId & " " & c.TypeName))
-        End Using
+        Dim cars = Post(Of List(Of A4VehiclesByIds))("Services/dllDomainService.svc/GetDettagliVeicoloPerCSV", "{""lCarIds"":[10001,10002],""ul"":{""userinfo"":""mario@officina"",""token"":""" & SiteToken() & """}}")
+        Assert.Equal({"10001 1.2 60", "10002 1.2 16V 80"}, cars.Select(Function(c) c.CarId & " " & c.TypeName))
     End Sub
 
     <Fact>

@@ -40,9 +40,12 @@ Public Class Handler
         Dim values As New List(Of Object)
         For Each p As ParameterInfo In m.GetParameters()
             Dim x As XElement = args.Element(p.Name)
+            If x Is Nothing Then values.Add(Nothing) : Continue For
+            ' Written back to JSON and read from there: Mono reads arrays of numbers from a JSON stream only.
+            x.Name = "root"
             Dim json As New IO.MemoryStream(), writer As XmlDictionaryWriter = JsonReaderWriterFactory.CreateJsonWriter(json)
-            If x IsNot Nothing Then x.Name = "root" : x.WriteTo(writer) : writer.Flush() : json.Position = 0
-            values.Add(If(x Is Nothing, Nothing, New DataContractJsonSerializer(p.ParameterType).ReadObject(json)))
+            x.WriteTo(writer) : writer.Flush() : json.Position = 0
+            values.Add(New DataContractJsonSerializer(p.ParameterType).ReadObject(json))
         Next
         Write(context, m.ReturnType, m.Invoke(New dllDomainService(), values.ToArray()))
     End Sub
