@@ -54,6 +54,13 @@ Public Class SessionTests
         Assert.Equal({"10001 1.2 60", "10002 1.2 16V 80"}, cars.Select(Function(c) c.CarId & " " & c.TypeName))
     End Sub
 
+    ' Over the site: a parameter sent as JSON null reaches the operation as Nothing.
+    <Fact>
+    Public Sub NullParameterOverTheSite()
+        Dim r = Post(Of listeArticoli)("Services/dllDomainService.svc/GetArticoli", "{""carIdPass"":""20001"",""assemblyGroupNodeIdPass"":0,""lGenericArticle"":[7],""nationalCodesPass"":null,""listaOE"":[],""ul"":{""userinfo"":""mario@officina"",""token"":""" & SiteToken() & """}}")
+        Assert.Equal({"FILTRALIA", "OLIOCLEAN"}, r.listaAM.Select(Function(a) a.BrandName))
+    End Sub
+
     <Fact>
     Public Sub VehicleSelected()
         Dim ul = Login()

@@ -40,7 +40,7 @@ Public Class Handler
         Dim values As New List(Of Object)
         For Each p As ParameterInfo In m.GetParameters()
             Dim x As XElement = args.Element(p.Name)
-            If x Is Nothing Then values.Add(Nothing) : Continue For
+            If x Is Nothing OrElse CStr(x.Attribute("type")) = "null" Then values.Add(Nothing) : Continue For
             ' Written back to JSON and read from there: Mono reads arrays of numbers from a JSON stream only.
             x.Name = "root"
             Dim json As New IO.MemoryStream(), writer As XmlDictionaryWriter = JsonReaderWriterFactory.CreateJsonWriter(json)
