@@ -28,7 +28,7 @@ Friend Function Uguale(ByVal x As XElement, ByVal y As XElement) As Boolean
   x.@OrdTag = y.@OrdTag AndAlso
   x.@RifIDVerifica = y.@RifIDVerifica AndAlso
   x.@RifIDControllo = y.@RifIDControllo AndAlso
-  Convert.ToDecimal(x.@RifIDTagliando.Replace(".", ",")) = Convert.ToDecimal(y.@RifIDTagliando.Replace(".", ",")) AndAlso
+  Convert.ToDecimal(x.@RifIDTagliando.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture) = Convert.ToDecimal(y.@RifIDTagliando.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture) AndAlso
   x.@RifIDDoc = y.@RifIDDoc AndAlso
   x.@TGGNumber = y.@TGGNumber AndAlso
   x.@DOCNumber = y.@DOCNumber AndAlso
@@ -46,7 +46,7 @@ Friend Function PrendiCodiceHash(ByVal _item As XElement) As Integer
  Dim hashOrdTag = _item.@OrdTag.GetHashCode
  Dim hashRifIDVerifica = _item.@RifIDVerifica.GetHashCode
  Dim hashRifIDControllo = _item.@RifIDControllo.GetHashCode
- Dim hashRifIDTagliando = Convert.ToDecimal(_item.@RifIDTagliando.Replace(".", ",")).GetHashCode
+ Dim hashRifIDTagliando = Convert.ToDecimal(_item.@RifIDTagliando.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture).GetHashCode
  Dim hashRifIDDoc = _item.@RifIDDoc.GetHashCode
  Dim hashTGGNumber = _item.@TGGNumber.GetHashCode
  Dim hashDOCNumber = _item.@DOCNumber.GetHashCode

@@ -67,7 +67,7 @@ Partial Public Class dllDomainService
 
             ' Original parts that the comparer does not find among the aftermarket articles
             ' are appended. If listaOE is Nothing this throws, and the result comes back empty
-            ' with no messaggio.
+            ' with the exception's message.
             articoliAGGIUNTIVI.AddRange(listaOE.Except(listaAM, New comparerA4GenericArticlesByManufacturer6D))
             listaAM.AddRange(articoliAGGIUNTIVI)
 
@@ -268,7 +268,7 @@ Partial Public Class dllDomainService
                                         Dim groupingNoDoppio_nopartnumber = From t In groupingPeriodi
                                                                             Where t.periodo_produzione_OE = b2.periodo_produzione_OE
                                                                             Select t
-                                        If groupingNoDoppio_nopartnumber IsNot Nothing OrElse groupingNoDoppio_nopartnumber.Count = 0 Then
+                                        If groupingNoDoppio_nopartnumber IsNot Nothing AndAlso groupingNoDoppio_nopartnumber.Count = 1 Then
                                             Dim new00 = New A4PartsEurotaxByTecdocD
                                             new00.Grouptext = bbb.Grouptext
                                             new00.Mastertext = bbb.Mastertext
@@ -331,7 +331,7 @@ Partial Public Class dllDomainService
                                                                       Where t.allestimento_OE = a1.allestimento_OE
                                                                       Select t
 
-                                            If stesso_allestimento IsNot Nothing OrElse stesso_allestimento.Count = 0 Then
+                                            If stesso_allestimento IsNot Nothing AndAlso stesso_allestimento.Count = 1 Then
                                                 Dim new000 = New A4PartsEurotaxByTecdocD
                                                 new000.Grouptext = c1.Grouptext
                                                 new000.Mastertext = c1.Mastertext
@@ -358,7 +358,7 @@ Partial Public Class dllDomainService
                                             new000.Side = c1.Side
                                             new000.SubGrouptext = c1.SubGrouptext
                                             new000.GenericArticle = c1.GenericArticle
-                                            new000.periodo_produzione_OE = provnew(0).allestimento_OE
+                                            new000.allestimento_OE = provnew(0).allestimento_OE
                                             new000.mostra_info_aggiuntive = True
                                             lista_dei_nodi_per_mostra_info_aggiuntive.Add(new000)
                                             ho_gia_fatto_volte += 1
@@ -452,17 +452,15 @@ Partial Public Class dllDomainService
                 End If
             End If
 
-            ' The message is set only when both lists are empty after a run without
-            ' exceptions.
+            ' After a run without exceptions, the message is set only when both lists are empty.
             If rl.listaOE.Count = 0 AndAlso rl.listaAM.Count = 0 Then
                 rl.messaggio = "Nessun ricambio disponibile per questo elemento!"
             End If
 
         Catch ex As Exception
-
+            rl.messaggio = ex.Message
         End Try
-        ' Any exception is swallowed, and rl is returned holding whatever was added before the
-        ' failure.
+        ' After an exception, rl holds whatever was added before the failure, and its message.
         Return rl
     End Function
 #End Region

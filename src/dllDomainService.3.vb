@@ -106,7 +106,7 @@ Partial Public Class dllDomainService
         Try
             Dim paramAssIds2 As ParamAssignedArticlesByIds2 = New ParamAssignedArticlesByIds2()
 
-            _listaArticleIds.Clear()
+            Dim iPrimo As Integer = _listaArticleIds.Count
 
             For Each aid As A4ArticlesIds In lIds
                 Dim idPair As A4ArticleIdsPairs = New A4ArticleIdsPairs()
@@ -115,8 +115,8 @@ Partial Public Class dllDomainService
                 _listaArticleIds.Add(idPair)
             Next
 
-            ' The pairs sent for this batch are also left in _listaArticleIds for the caller.
-            paramAssIds2.ArticleIdPair = _listaArticleIds.ToArray()
+            ' The pairs of this batch are sent, and added to those of the batches before for the caller.
+            paramAssIds2.ArticleIdPair = _listaArticleIds.Skip(iPrimo).ToArray()
 
             paramAssIds2.Attributs = False
             paramAssIds2.Documents = False
@@ -148,6 +148,7 @@ Partial Public Class dllDomainService
                     ' Links the returned article back to its batch entry by ArticleId, which
                     ' supplies the link id, generic name and article number.
                     Dim artNumb As A4ArticlesIds = lIds.FirstOrDefault(Function(f) f.ArticleId = ai.AssignedArticle.ArticleId)
+                    If artNumb Is Nothing Then Continue For
 
                     Dim sStato As String = ""
                     If artStates.ContainsKey(ai.AssignedArticle.ArticleState) Then
@@ -157,7 +158,7 @@ Partial Public Class dllDomainService
                     Dim sDescrizione = ""
                     Dim sChiavi As New List(Of String())
                     Dim bAggiungiCriterio As Boolean = False
-                    Dim sArticleAddName As String = ai.AssignedArticle.ArticleAddName.Trim
+                    Dim sArticleAddName As String = If(ai.AssignedArticle.ArticleAddName, "").Trim
 
                     ' An empty, "-" or "_" add-name counts as no specification. The test uses the
                     ' trimmed text, but the untrimmed value goes into the criterion and the

@@ -22,7 +22,7 @@ Partial Public Class dllDomainService
             End If
             Dim count As Integer = DefinitiveList.Count
             Const limit As Integer = 25
-            Dim g As Integer = Math.Floor(count / limit)
+            Dim g As Integer = Math.Floor((count - 1) / limit)
             For i = 0 To g
                 Dim li As Integer = i * limit
                 Dim lf As Integer = 0
@@ -40,8 +40,8 @@ Partial Public Class dllDomainService
     Private Sub aggiungiGruppo(ByVal lPrimaria As List(Of A4ArticleDirectSearchAll), ByRef lDefinitiva As List(Of P_RicambiDGItem), ByRef lIds() As Long, ByVal temparioPass As String, ByVal articleStates As Dictionary(Of Long, String), ByVal sDocsFromTecdoc As String, ByVal sPathImages As String, ByVal sImgForn As List(Of String), ByVal ul As utente_loggato)
         Try
             Dim a As New ParamDirectArticlesByIds2
-            lIds = (From n In lPrimaria Select n.ArticleId).ToArray()
-            a.ArticleId = (From n In lIds Select CType(CInt(n), Integer?)).ToArray()
+            lIds = If(lIds, New Long() {}).Concat(From n In lPrimaria Select n.ArticleId).ToArray()
+            a.ArticleId = (From n In lPrimaria Select CType(CInt(n.ArticleId), Integer?)).ToArray()
             a.Attributs = False
             a.Documents = False
             a.DocumentsData = False
@@ -64,13 +64,14 @@ Partial Public Class dllDomainService
                 For Each artItem In artList
 
                     Dim t01Prevalente As A4ArticleDirectSearchAll = (From n In lPrimaria Where n.ArticleId = artItem.DirectArticle.ArticleId).FirstOrDefault()
+                    If t01Prevalente Is Nothing Then Continue For
                     Dim articleState As String = ""
                     If articleStates.ContainsKey(CLng(artItem.DirectArticle.ArticleState)) Then
                         articleState = articleStates(CLng(artItem.DirectArticle.ArticleState))
                     End If
                     Dim specificaArticolo As String = ""
 
-                    Dim tempAddname As String = artItem.DirectArticle.ArticleAddName.Trim()
+                    Dim tempAddname As String = If(artItem.DirectArticle.ArticleAddName, "").Trim()
                     Select Case tempAddname
                     Case "", "-", "_"
                         'no needed
@@ -145,6 +146,8 @@ Partial Public Class dllDomainService
     Public Function SetArticoloSelezionato(ByVal userinfo As String, ByVal xeParameters As IEnumerable(Of XElement)) As Boolean
         Dim isOk As Boolean = False
         Try
+            ' The articles sent replace those the user selected before.
+            clearOlds(userinfo, False, False, True)
             For Each xeX In xeParameters
                 Dim descrizioneArticolo As String = xeX.Element("descrizione").Value
                 Dim separatorPosition As Integer = descrizioneArticolo.IndexOf(" - h:mm")
@@ -160,7 +163,7 @@ Partial Public Class dllDomainService
                     Next
                 End If
                 Dim dblPrezzoSingolo As Double = 0
-                Double.TryParse(xeX.Element("prezzoUnitario").Value.Replace(".", ","), dblPrezzoSingolo)
+                Double.TryParse(xeX.Element("prezzoUnitario").Value.Replace(",", "."), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, dblPrezzoSingolo)
                 If dblPrezzoSingolo < 0 Then
                     dblPrezzoSingolo = 0
                 End If

@@ -60,11 +60,10 @@ Partial Public Class dllDomainService
                     'filtro selezionando solo quelli applicabili sulla auto
                     Dim xeTagDataFilter = xeGestioneTagAllData.
                                         Where(Function(x) x.@enabled = True)
-                    ' Ids are matched as numbers after swapping "." for ",", which relies on the
-                    ' current culture using the comma as decimal separator. A non-numeric
-                    ' rife_id_art throws and ends the whole call.
+                    ' Ids are matched as numbers, read with "." as decimal separator whatever the
+                    ' current culture. A non-numeric rife_id_art throws and ends the whole call.
                     Dim xeTagRicambiPlus = From t1 In xeTagDataFilter
-                                           Join t2 In xeTagliando On Convert.ToDecimal(t1.@rife_id_art.Replace(".", ",")) Equals Convert.ToDecimal(t2.@rife_id_art.Replace(".", ","))
+                                           Join t2 In xeTagliando On Convert.ToDecimal(t1.@rife_id_art.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture) Equals Convert.ToDecimal(t2.@rife_id_art.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
                                            Select t1
 
                     ' Parts accumulate across steps. Except drops rows the comparer sees as
@@ -89,7 +88,7 @@ Partial Public Class dllDomainService
                     ' is True only where a matching id exists. Distinct above keeps a service from
                     ' appearing twice for the same id text.
                     Dim tagliandiInthisStep = From t1 In xeTagliando
-                                              Group Join t2 In xeTagValid On Convert.ToDecimal(t1.@rife_id_tagliando.Replace(".", ",")) Equals Convert.ToDecimal(t2.Replace(".", ",")) Into g = Group
+                                              Group Join t2 In xeTagValid On Convert.ToDecimal(t1.@rife_id_tagliando.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture) Equals Convert.ToDecimal(t2.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture) Into g = Group
                                               From ric In g.DefaultIfEmpty
                                               Select Tagliando = t1.@tagliando,
                                                      RifIDTagliando = t1.@rife_id_tagliando,

@@ -195,7 +195,7 @@ Partial Public Class dllDomainService
 
     <Invoke(HasSideEffects:=True)>
     Public Function GetUserIsLogged(ByVal userinfo As String, ByVal tokeninfo As String) As Boolean
-        Dim bRis As Boolean = True
+        Dim bRis As Boolean = False
 
         Try
             bRis = (From ul As utente_loggato In utenti_loggati.lista_utenti_loggati
@@ -214,7 +214,7 @@ Partial Public Class dllDomainService
         Dim res As String() = Nothing
         Try
             ullist = (From ul As utente_loggato In utenti_loggati.lista_utenti_loggati
-                      Where ul.userinfo = userinfo
+                      Where ul.userinfo = userinfo AndAlso HttpContext.Current.User.Identity.IsAuthenticated AndAlso HttpContext.Current.User.Identity.Name = userinfo
                                     ).FirstOrDefault()
             If ullist IsNot Nothing Then
 

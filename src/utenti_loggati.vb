@@ -27,7 +27,7 @@ End Class
 Public Module veicoli_selezionati
 Public lista_veicoli_selezionati As New List(Of veicolo_selezionato)
 Public Sub Add(ByVal vs As veicolo_selezionato)
- clearOlds(vs.userinfo, False, False, True)
+ clearOlds(vs.userinfo, False, True, False)
  lista_veicoli_selezionati.Add(vs)
 End Sub
 End Module
@@ -64,7 +64,7 @@ End Class
 Public Module articoli_selezionati
 Public lista_articoli_selezionati As New List(Of articolo_selezionato)
 Public Sub Add(ByVal ar As articolo_selezionato)
- clearOlds(ar.userinfo, False, True, False)
+ clearOlds(ar.userinfo, False, False, False)
  lista_articoli_selezionati.Add(ar)
 End Sub
 End Module

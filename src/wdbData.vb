@@ -116,12 +116,13 @@ Public Class wdbData
 
   Catch ex As WebException
    Dim webResponse As HttpWebResponse = DirectCast(ex.Response, HttpWebResponse)
+   If webResponse IsNot Nothing Then webResponse.Close()
    Return ""
   Catch ex As Exception
    Return ""
   End Try
  End Function
- Friend Shared Function APICall(ByVal urlResource As String) As String
+ Friend Shared Function APICall(ByVal urlResource As String, Optional ByVal bRiprova As Boolean = True) As String
   Try
    ' per garantire che le chiamate (successive) vadano a buon fine bisogna reinstanziare l'http e quindi
    ' tokenWDB lo leggiamo necessariamente con la GET .... in questo modo si va a capo all'errore 504 e rigenera anche il token
@@ -139,11 +140,13 @@ Public Class wdbData
    End If
   Catch ex As WebException
    Dim webResponse As HttpWebResponse = DirectCast(ex.Response, HttpWebResponse)
-   If webResponse IsNot Nothing AndAlso webResponse.StatusCode = HttpStatusCode.GatewayTimeout Then
+   Dim bScaduto As Boolean = webResponse IsNot Nothing AndAlso webResponse.StatusCode = HttpStatusCode.GatewayTimeout
+   If webResponse IsNot Nothing Then webResponse.Close()
+   If bScaduto AndAlso bRiprova Then
     ' se e' scaduto riceverò un 504  e provvedo a ricevere un nuovo token e REINVIO la stessa richiesta
     _tokenWDB = GetToken()
-    ' richiamo ricorsivamente la funzione per andare a buon fine
-    Return APICall(urlResource)
+    ' richiamo la funzione una sola volta: un secondo 504 col nuovo token restituisce ""
+    Return APICall(urlResource, False)
    End If
    Return ""
   Catch ex As Exception

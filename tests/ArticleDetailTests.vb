@@ -49,7 +49,9 @@ Public Class ArticleDetailTests
     <Fact>
     Public Sub CaricaDati_AllBatchesOf25_EveryBrandWhenNonePreferred()
         Dim ul = Login()
-        Assert.Equal(28, svc.GetArticoliRicercaDiretta("ft", 0, "", states, "doc/{0}/{1}", "img/", imgs, ul).lArticoliRD.Count)
+        Dim r = svc.GetArticoliRicercaDiretta("ft", 0, "", states, "doc/{0}/{1}", "img/", imgs, ul)
+        Assert.Equal(28, r.lArticoliRD.Count)
+        Assert.Equal(r.lArticoliRD.Select(Function(a) a.articleId), r.lIds)
         Assert.Equal({"AUTOSTOP"}, svc.GetArticoliRicercaDiretta("880", 0, "", states, "doc/{0}/{1}", "img/", imgs, ul).lArticoliRD.Select(Function(a) a.BrandName))
     End Sub
 

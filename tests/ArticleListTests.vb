@@ -15,6 +15,10 @@ Public Class ArticleListTests
         Assert.Equal("", r.messaggio)
         Dim none = New dllDomainService().GetArticoli("20001", 100002, Nothing, Codes("IKE20001A"), New List(Of A4GenericArticlesByManufacturer6D), Login())
         Assert.Equal("Nessun ricambio disponibile per questo elemento!", none.messaggio)
+        ' two parts of one group in the same period, told apart by their trim
+        Dim trims = New dllDomainService().GetArticoli("20001", 0, {7L}, Codes("IKE20001A"), New List(Of A4GenericArticlesByManufacturer6D), Login())
+        Assert.Equal({"55256470  ", "60811111  147 1.6 TS", "60822222  147 1.6 TS ECO"}, trims.listaOE.Select(Function(o) $"{o.Partnumber} {o.periodo_produzione_OE} {o.allestimento_OE}"))
+        Assert.Equal("Sessione scaduta!", New dllDomainService().GetArticoli("10001", 100002, Nothing, Nothing, New List(Of A4GenericArticlesByManufacturer6D), New utente_loggato()).messaggio)
     End Sub
 
     <Fact>
@@ -30,6 +34,7 @@ Public Class ArticleListTests
         Dim states As New Dictionary(Of Long, String) From {{1, "normale.png"}}
         Dim r = New dllDomainService().GetArticoliAM("30", "402", 0, "h:mm 1:10", "35", "1", "10001", states, Login())
         Assert.Equal(26, r.listaDettagliAM.Count)
+        Assert.Equal(r.listaDettagliAM.Select(Function(a) a.articleLinkId), r.listaArticleIds.Select(Function(p) p.ArticleLinkId))
         Dim d = r.listaDettagliAM(0)
         Assert.Equal({"FT 2301", "1.234,50", "normale.png", "Normale", "h:mm 1:10", "90001"}, {d.articleNumber, d.prezzo, d.imgStato, d.stato, d.tempario, CStr(d.articleLinkId)})
         ' a repeated key is numbered in the description and left out of the criteria

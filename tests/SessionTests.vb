@@ -1,5 +1,6 @@
 Imports System.Runtime.Serialization.Json
 Imports System.Web
+Imports System.Security.Principal
 Imports System.Web.Hosting
 Imports A4Library
 
@@ -14,10 +15,13 @@ Public Class SessionTests
 
     <Fact>
     Public Sub UserInfosRegisterTheClientAddress()
+        Dim other = Login("anna@officina")
         Dim ul = Login()
         A4TecdocService2.DynamicAddresses.Clear()
-        HttpContext.Current = New HttpContext(New SimpleWorkerRequest("/", "", "", "", IO.TextWriter.Null))
+        HttpContext.Current = New HttpContext(New SimpleWorkerRequest("/", "", "", "", IO.TextWriter.Null)) With {.User = New GenericPrincipal(New GenericIdentity(ul.userinfo), Nothing)}
         Assert.Equal({ul.userinfo, ul.token, ul.gruppo}, New dllDomainService().GetUserInfos(ul.userinfo))
+        ' another user's session is not handed to the signed-in user
+        Assert.Null(New dllDomainService().GetUserInfos(other.userinfo))
         HttpContext.Current = Nothing
         Assert.Equal({"127.0.0.1"}, A4TecdocService2.DynamicAddresses)
     End Sub
@@ -64,8 +68,10 @@ Public Class SessionTests
     <Fact>
     Public Sub VehicleSelected()
         Dim ul = Login()
+        Assert.True(New dllDomainService().SetVeicoloSelezionato(ul.userinfo, "FIAT", "Punto", "1.2 60", "188A4000", "35", "1001", "10001", "P", "60", "44"))
         Assert.True(New dllDomainService().SetVeicoloSelezionato(ul.userinfo, "FIAT", "Panda", "1.2", "169A4000", "35", "1234", "5678", "P", "69", "51"))
-        Dim v = veicoli_selezionati.lista_veicoli_selezionati.Last()
+        ' the vehicle selected before is replaced
+        Dim v = veicoli_selezionati.lista_veicoli_selezionati.Single(Function(x) x.userinfo = ul.userinfo)
         Assert.Equal({ul.userinfo, "FIAT", "Panda", "169A4000", "5678", "P", "51"}, {v.userinfo, v.manuName, v.modName, v.motorCodes, v.carId, v.carType, v.KW})
     End Sub
 
@@ -74,7 +80,13 @@ Public Class SessionTests
         Dim ul = Login("anna@officina")
         Dim art = Function(n As String) XElement.Parse("<a><articleNumber> " & n & " </articleNumber><descrizione>Filtro olio - h:mm 0:30</descrizione>" &
             "<descrizioneAggiuntiva>lungo; 12V </descrizioneAggiuntiva><prezzoUnitario>12.50</prezzoUnitario><quantitaInteger>2</quantitaInteger><tempo>0:30</tempo></a>")
-        Assert.True(New dllDomainService().SetArticoloSelezionato(ul.userinfo, {art("OC 90"), art("OC 91")}))
+        Dim svc As New dllDomainService()
+        Assert.True(svc.SetVeicoloSelezionato(ul.userinfo, "FIAT", "Panda", "1.2", "169A4000", "35", "1234", "5678", "P", "69", "51"))
+        Assert.True(svc.SetArticoloSelezionato(ul.userinfo, {art("OC 80")}))
+        Assert.True(svc.SetArticoloSelezionato(ul.userinfo, {art("OC 90"), art("OC 91")}))
+        ' the articles sent replace those selected before; the vehicle stays, and a new vehicle keeps the articles
+        Assert.True(svc.SetVeicoloSelezionato(ul.userinfo, "FIAT", "Punto", "1.2 60", "188A4000", "35", "1001", "10001", "P", "60", "44"))
+        Assert.Equal("10001", veicoli_selezionati.lista_veicoli_selezionati.Single(Function(v) v.userinfo = ul.userinfo).carId)
         Dim l = articoli_selezionati.lista_articoli_selezionati.Where(Function(a) a.userinfo = ul.userinfo).ToList()
         Assert.Equal({"OC 90", "OC 91"}, l.Select(Function(a) a.articleNumber))
         Assert.Equal({"Filtro olio", "12,5", "2", "0:30"}, {l(0).articleDescription, l(0).articlePrice, l(0).quantity, l(0).time})

@@ -4,6 +4,7 @@ Imports System.Reflection
 Imports System.Runtime.Serialization.Json
 Imports System.ServiceModel.DomainServices.Server
 Imports System.Web
+Imports System.Web.Security
 Imports System.Xml
 Imports Absolute_RIA.Service
 
@@ -20,6 +21,14 @@ Public Class Handler
         Dim args As XElement = XElement.Load(JsonReaderWriterFactory.CreateJsonReader(context.Request.InputStream, XmlDictionaryReaderQuotas.Max))
         Dim path As String = context.Request.Path
         Dim op As String = path.Substring(path.LastIndexOf("/") + 1)
+        ' The user that the login's cookie names (GetUserInfos answers that user alone); a cookie that this
+        ' site can't read, such as one from before its restart, names nobody.
+        Dim auth As HttpCookie = context.Request.Cookies(FormsAuthentication.FormsCookieName), ticket As FormsAuthenticationTicket = Nothing
+        Try
+            If auth IsNot Nothing Then ticket = FormsAuthentication.Decrypt(auth.Value)
+        Catch ex As Exception
+        End Try
+        If ticket IsNot Nothing AndAlso Not ticket.Expired Then context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(ticket), Nothing)
         If path = "/Login" Then
             Dim user As String = CStr(args.Element("user"))
             If Not dllDomainService.AddAbsoluteUser(user, CStr(args.Element("password")), True) Then
@@ -29,6 +38,7 @@ Public Class Handler
             Dim ul As New utente_loggato With {.userinfo = user, .token = Guid.NewGuid().ToString(), .gruppo = CStr(args.Element("group"))}
             utenti_loggati.clearOlds(user, True, False, False)
             utenti_loggati.lista_utenti_loggati.Add(ul)
+            FormsAuthentication.SetAuthCookie(user, False)
             Write(context, GetType(String), ul.token)
             Return
         End If
