@@ -64,6 +64,7 @@ End Class
 Public Module articoli_selezionati
 Public lista_articoli_selezionati As New List(Of articolo_selezionato)
 Public Sub Add(ByVal ar As articolo_selezionato)
+ ' gli articoli meno recenti li elimina SetArticoloSelezionato, una volta per tutti quelli inviati insieme
  clearOlds(ar.userinfo, False, False, False)
  lista_articoli_selezionati.Add(ar)
 End Sub

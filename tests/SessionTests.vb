@@ -1,6 +1,6 @@
 Imports System.Runtime.Serialization.Json
-Imports System.Web
 Imports System.Security.Principal
+Imports System.Web
 Imports System.Web.Hosting
 Imports A4Library
 
@@ -84,9 +84,9 @@ Public Class SessionTests
         Assert.True(svc.SetVeicoloSelezionato(ul.userinfo, "FIAT", "Panda", "1.2", "169A4000", "35", "1234", "5678", "P", "69", "51"))
         Assert.True(svc.SetArticoloSelezionato(ul.userinfo, {art("OC 80")}))
         Assert.True(svc.SetArticoloSelezionato(ul.userinfo, {art("OC 90"), art("OC 91")}))
-        ' the articles sent replace those selected before; the vehicle stays, and a new vehicle keeps the articles
+        ' the articles sent replace those selected before and keep the vehicle; a new vehicle keeps the articles
+        Assert.Equal("5678", veicoli_selezionati.lista_veicoli_selezionati.Single(Function(v) v.userinfo = ul.userinfo).carId)
         Assert.True(svc.SetVeicoloSelezionato(ul.userinfo, "FIAT", "Punto", "1.2 60", "188A4000", "35", "1001", "10001", "P", "60", "44"))
-        Assert.Equal("10001", veicoli_selezionati.lista_veicoli_selezionati.Single(Function(v) v.userinfo = ul.userinfo).carId)
         Dim l = articoli_selezionati.lista_articoli_selezionati.Where(Function(a) a.userinfo = ul.userinfo).ToList()
         Assert.Equal({"OC 90", "OC 91"}, l.Select(Function(a) a.articleNumber))
         Assert.Equal({"Filtro olio", "12,5", "2", "0:30"}, {l(0).articleDescription, l(0).articlePrice, l(0).quantity, l(0).time})
