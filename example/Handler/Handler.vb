@@ -21,14 +21,6 @@ Public Class Handler
         Dim args As XElement = XElement.Load(JsonReaderWriterFactory.CreateJsonReader(context.Request.InputStream, XmlDictionaryReaderQuotas.Max))
         Dim path As String = context.Request.Path
         Dim op As String = path.Substring(path.LastIndexOf("/") + 1)
-        ' The user that the login's cookie names (GetUserInfos answers that user alone); a cookie that this
-        ' site can't read, such as one from before its restart, names nobody.
-        Dim auth As HttpCookie = context.Request.Cookies(FormsAuthentication.FormsCookieName), ticket As FormsAuthenticationTicket = Nothing
-        Try
-            If auth IsNot Nothing Then ticket = FormsAuthentication.Decrypt(auth.Value)
-        Catch ex As Exception
-        End Try
-        If ticket IsNot Nothing AndAlso Not ticket.Expired Then context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(ticket), Nothing)
         If path = "/Login" Then
             Dim user As String = CStr(args.Element("user"))
             If Not dllDomainService.AddAbsoluteUser(user, CStr(args.Element("password")), True) Then
@@ -47,6 +39,14 @@ Public Class Handler
             context.Response.StatusCode = 404
             Return
         End If
+        ' The user that the login's cookie names (GetUserInfos answers that user alone); a cookie that this
+        ' site can't read, such as one from before its restart, names nobody.
+        Dim auth As HttpCookie = context.Request.Cookies(FormsAuthentication.FormsCookieName), ticket As FormsAuthenticationTicket = Nothing
+        Try
+            If auth IsNot Nothing Then ticket = FormsAuthentication.Decrypt(auth.Value)
+        Catch ex As Exception
+        End Try
+        If ticket IsNot Nothing AndAlso Not ticket.Expired Then context.User = New System.Security.Principal.GenericPrincipal(New FormsIdentity(ticket), Nothing)
         Dim values As New List(Of Object)
         For Each p As ParameterInfo In m.GetParameters()
             Dim x As XElement = args.Element(p.Name)
