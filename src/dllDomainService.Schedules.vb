@@ -4,8 +4,6 @@ Imports System.Data.SqlClient
 Imports System.Linq
 Imports System.Xml
 Imports System.Xml.Linq
-Imports Absolute_RIA.Library
-Imports A4WdbBaseLib
 Imports System.Collections.Generic
 Imports net.belrelix.functions
 

@@ -5,7 +5,6 @@ Imports System.Web.Configuration
 Imports A4Library
 
 Imports System.Resources
-Imports System.ServiceModel.DomainServices.Server.ApplicationServices
 
 
 Partial Public Class dllDomainService
