@@ -76,18 +76,18 @@ Partial Public Class dllDomainService
             If listaAM IsNot Nothing AndAlso listaAM.Count > 0 Then
 
                 Dim dictionary = ourBrands(ul)
-                Dim otizi = From a In dictionary
-                            Join ggg In listaAM On a.Key Equals ggg.BrandNo Select ggg
+                Dim articoliPreferiti = From a In dictionary
+                                        Join articolo In listaAM On a.Key Equals articolo.BrandNo Select articolo
 
                 Dim listaAM_filtered As New List(Of A4GenericArticlesByManufacturer6D)
 
                 ' If no article belongs to a preferred brand, every article is kept. Otherwise
                 ' only preferred-brand articles are kept. The filtered list is used for repair
                 ' times and for the returned list.
-                If otizi.Count = 0 Then
+                If articoliPreferiti.Count = 0 Then
                     listaAM_filtered.AddRange(listaAM)
                 Else
-                    listaAM_filtered.AddRange(otizi)
+                    listaAM_filtered.AddRange(articoliPreferiti)
                 End If
 
                 ' The distinct GenericArticleIds come from the unfiltered listaAM, so repair
@@ -164,35 +164,35 @@ Partial Public Class dllDomainService
 
                         ''senza dopppioni vado a prendere tutti i lati che vanno bene, poi li uniamo come testo eliminando i doppioni 
                         ''li riordino nella lista con i doppioni e aggiorno la proprieta del lato con la somma di tutti i lati
-                        For Each ff In groupingNoDoppioni1
+                        For Each nodo In groupingNoDoppioni1
                             Dim lato_di_questo_nodo = ""
                             ' These are the distinct sides of one group/master/subgroup/part
                             ' number, joined in order. For example "DX" and "SX" give "DX /
                             ' SX". A single side is kept as it is.
                             Dim lati = (From t In lista_articoliOE_Completa_conDoppioni
-                                        Where t.Grouptext = ff.Grouptext AndAlso t.Mastertext = ff.Mastertext AndAlso t.SubGrouptext = ff.SubGrouptext AndAlso t.Partnumber = ff.Partnumber
+                                        Where t.Grouptext = nodo.Grouptext AndAlso t.Mastertext = nodo.Mastertext AndAlso t.SubGrouptext = nodo.SubGrouptext AndAlso t.Partnumber = nodo.Partnumber
                                         Order By t.Side
                                         Select t.Side).Distinct
                             If lati IsNot Nothing AndAlso lati.Count > 0 Then
                                 If lati.Count = 1 Then
                                     lato_di_questo_nodo = lati(0)
                                 Else
-                                    For Each ddd In lati
-                                        lato_di_questo_nodo &= ddd & " / "
+                                    For Each lato In lati
+                                        lato_di_questo_nodo &= lato & " / "
                                     Next
                                     ' Removes the trailing " / " left by the loop.
                                     lato_di_questo_nodo = lato_di_questo_nodo.Remove(lato_di_questo_nodo.LastIndexOf(" / "), 3)
                                 End If
                             End If
                             Dim query = From t In lista_articoliOE_Completa_conDoppioni
-                                        Where t.Grouptext = ff.Grouptext AndAlso t.Mastertext = ff.Mastertext AndAlso t.SubGrouptext = ff.SubGrouptext AndAlso t.Partnumber = ff.Partnumber
+                                        Where t.Grouptext = nodo.Grouptext AndAlso t.Mastertext = nodo.Mastertext AndAlso t.SubGrouptext = nodo.SubGrouptext AndAlso t.Partnumber = nodo.Partnumber
                                         Select t
 
-                            For Each fff In query
+                            For Each ricambioOE In query
                                 ' Every row of the group gets the combined side, so left and
                                 ' right rows now share one Side value and fall into one group
                                 ' below.
-                                fff.Side = lato_di_questo_nodo
+                                ricambioOE.Side = lato_di_questo_nodo
                             Next
 
                         Next
@@ -213,13 +213,13 @@ Partial Public Class dllDomainService
 
                         ''questo ciclio lo uso per andare a bullementare tutti i ricambi dello stesso gruppo cioè uguale codine nazionale e basta, mi conta quanti ricambi aggiuntivi devo mettere
 
-                        For Each aaa In groupingInfoAggiuntive
+                        For Each gruppo In groupingInfoAggiuntive
 
                             ' These are all rows sharing group texts and the combined side.
                             ' Their distinct part/price/time combinations decide whether extra
                             ' info is needed.
                             Dim nodi_del_gruppo = From t In lista_articoliOE_nodoppioni1
-                                                  Where t.Grouptext = aaa.Grouptext AndAlso t.Mastertext = aaa.Mastertext AndAlso t.Side = aaa.Side AndAlso t.SubGrouptext = aaa.SubGrouptext
+                                                  Where t.Grouptext = gruppo.Grouptext AndAlso t.Mastertext = gruppo.Mastertext AndAlso t.Side = gruppo.Side AndAlso t.SubGrouptext = gruppo.SubGrouptext
                                                   Select t
 
                             ''senza dopppioni
@@ -231,19 +231,19 @@ Partial Public Class dllDomainService
                             ' A single combination yields one row, with no period, no trim and
                             ' mostra_info_aggiuntive left False.
                             If groupingNoDoppioni.Count = 1 Then
-                                Dim new0 = New A4PartsEurotaxByTecdocD
-                                new0.Grouptext = groupingNoDoppioni(0).Grouptext
-                                new0.Mastertext = groupingNoDoppioni(0).Mastertext
-                                new0.Partnumber = groupingNoDoppioni(0).Partnumber
-                                new0.Price = groupingNoDoppioni(0).Price
-                                new0.tempario = groupingNoDoppioni(0).tempario
-                                new0.Side = groupingNoDoppioni(0).Side
-                                new0.SubGrouptext = groupingNoDoppioni(0).SubGrouptext
-                                new0.GenericArticle = groupingNoDoppioni(0).GenericArticle
-                                lista_articoliOE_ricambi.Add(new0)
+                                Dim nuovaRiga = New A4PartsEurotaxByTecdocD
+                                nuovaRiga.Grouptext = groupingNoDoppioni(0).Grouptext
+                                nuovaRiga.Mastertext = groupingNoDoppioni(0).Mastertext
+                                nuovaRiga.Partnumber = groupingNoDoppioni(0).Partnumber
+                                nuovaRiga.Price = groupingNoDoppioni(0).Price
+                                nuovaRiga.tempario = groupingNoDoppioni(0).tempario
+                                nuovaRiga.Side = groupingNoDoppioni(0).Side
+                                nuovaRiga.SubGrouptext = groupingNoDoppioni(0).SubGrouptext
+                                nuovaRiga.GenericArticle = groupingNoDoppioni(0).GenericArticle
+                                lista_articoliOE_ricambi.Add(nuovaRiga)
                             Else
                                 Dim ho_inserito_noduplicate_list As Boolean = False
-                                Dim c_ho_aggiunto_in_noduplicat_dictonary = 0
+                                Dim c_ho_aggiunto_in_noduplicate_list = 0
                                 Dim ho_gia_fatto_volte = 0
 
                                 ' The rows are regrouped with the production period included,
@@ -255,32 +255,32 @@ Partial Public Class dllDomainService
 
                                 Dim datiNoDoppioniContaLISTATUTTA As New List(Of A4PartsEurotaxByTecdocD)
 
-                                For Each bbb In groupingNoDoppioni
+                                For Each ricambio In groupingNoDoppioni
 
-                                    Dim provnew1 = From t In groupingPeriodi
-                                                   Where t.Partnumber = bbb.Partnumber AndAlso t.Price = bbb.Price AndAlso t.tempario = bbb.tempario
-                                                   Select t
+                                    Dim periodiDelRicambio = From t In groupingPeriodi
+                                                             Where t.Partnumber = ricambio.Partnumber AndAlso t.Price = ricambio.Price AndAlso t.tempario = ricambio.tempario
+                                                             Select t
 
                                     Dim raggruppo As Boolean = False
 
-                                    For Each b2 In provnew1
+                                    For Each periodo In periodiDelRicambio
 
                                         Dim groupingNoDoppio_nopartnumber = From t In groupingPeriodi
-                                                                            Where t.periodo_produzione_OE = b2.periodo_produzione_OE
+                                                                            Where t.periodo_produzione_OE = periodo.periodo_produzione_OE
                                                                             Select t
                                         If groupingNoDoppio_nopartnumber IsNot Nothing AndAlso groupingNoDoppio_nopartnumber.Count = 1 Then
-                                            Dim new00 = New A4PartsEurotaxByTecdocD
-                                            new00.Grouptext = bbb.Grouptext
-                                            new00.Mastertext = bbb.Mastertext
-                                            new00.Partnumber = bbb.Partnumber
-                                            new00.Price = bbb.Price
-                                            new00.tempario = bbb.tempario
-                                            new00.Side = bbb.Side
-                                            new00.SubGrouptext = bbb.SubGrouptext
-                                            new00.GenericArticle = bbb.GenericArticle
-                                            new00.periodo_produzione_OE = b2.periodo_produzione_OE
-                                            new00.mostra_info_aggiuntive = True
-                                            datiNoDoppioniContaLISTATUTTA.Add(new00)
+                                            Dim nuovaRiga = New A4PartsEurotaxByTecdocD
+                                            nuovaRiga.Grouptext = ricambio.Grouptext
+                                            nuovaRiga.Mastertext = ricambio.Mastertext
+                                            nuovaRiga.Partnumber = ricambio.Partnumber
+                                            nuovaRiga.Price = ricambio.Price
+                                            nuovaRiga.tempario = ricambio.tempario
+                                            nuovaRiga.Side = ricambio.Side
+                                            nuovaRiga.SubGrouptext = ricambio.SubGrouptext
+                                            nuovaRiga.GenericArticle = ricambio.GenericArticle
+                                            nuovaRiga.periodo_produzione_OE = periodo.periodo_produzione_OE
+                                            nuovaRiga.mostra_info_aggiuntive = True
+                                            datiNoDoppioniContaLISTATUTTA.Add(nuovaRiga)
                                             raggruppo = True
                                             Exit For
                                         End If
@@ -288,25 +288,25 @@ Partial Public Class dllDomainService
                                     Next
 
                                     If raggruppo = False Then
-                                        Dim new00 = New A4PartsEurotaxByTecdocD
-                                        new00.Grouptext = bbb.Grouptext
-                                        new00.Mastertext = bbb.Mastertext
-                                        new00.Partnumber = bbb.Partnumber
-                                        new00.Price = bbb.Price
-                                        new00.tempario = bbb.tempario
-                                        new00.Side = bbb.Side
-                                        new00.SubGrouptext = bbb.SubGrouptext
-                                        new00.GenericArticle = bbb.GenericArticle
-                                        new00.periodo_produzione_OE = provnew1(0).periodo_produzione_OE
-                                        new00.mostra_info_aggiuntive = True
-                                        datiNoDoppioniContaLISTATUTTA.Add(new00)
-                                        c_ho_aggiunto_in_noduplicat_dictonary += 1
+                                        Dim nuovaRiga = New A4PartsEurotaxByTecdocD
+                                        nuovaRiga.Grouptext = ricambio.Grouptext
+                                        nuovaRiga.Mastertext = ricambio.Mastertext
+                                        nuovaRiga.Partnumber = ricambio.Partnumber
+                                        nuovaRiga.Price = ricambio.Price
+                                        nuovaRiga.tempario = ricambio.tempario
+                                        nuovaRiga.Side = ricambio.Side
+                                        nuovaRiga.SubGrouptext = ricambio.SubGrouptext
+                                        nuovaRiga.GenericArticle = ricambio.GenericArticle
+                                        nuovaRiga.periodo_produzione_OE = periodiDelRicambio(0).periodo_produzione_OE
+                                        nuovaRiga.mostra_info_aggiuntive = True
+                                        datiNoDoppioniContaLISTATUTTA.Add(nuovaRiga)
+                                        c_ho_aggiunto_in_noduplicate_list += 1
                                     End If
                                 Next
 
                                 Dim lista_dei_nodi_per_mostra_info_aggiuntive = New List(Of A4PartsEurotaxByTecdocD)
 
-                                If c_ho_aggiunto_in_noduplicat_dictonary = 0 Then ''' mi vuol dire che tutti i nodi aggiaunti erano uguali quindi mostro il nodo assieme a tutti i ricambi che sono staati raggruppati senza info aggiuntive
+                                If c_ho_aggiunto_in_noduplicate_list = 0 Then ''' mi vuol dire che tutti i nodi aggiaunti erano uguali quindi mostro il nodo assieme a tutti i ricambi che sono staati raggruppati senza info aggiuntive
                                     lista_articoliOE_ricambi.AddRange(datiNoDoppioniContaLISTATUTTA)
                                     ho_inserito_noduplicate_list = True
                                 Else ''' sono presenti piu link ad uno stesso nodo e dunque dovro cliccare
@@ -317,50 +317,50 @@ Partial Public Class dllDomainService
                                                                             Into Group
                                                                             Select Partnumber, Price, tempario, allestimento_OE
 
-                                    For Each c1 In groupingNoDoppioni
+                                    For Each ricambio In groupingNoDoppioni
 
-                                        Dim provnew = From t In grouping_causa_di_info_aggiuntive
-                                                      Where t.Partnumber = c1.Partnumber AndAlso t.Price = c1.Price AndAlso t.tempario = c1.tempario
-                                                      Select t
+                                        Dim allestimentiDelRicambio = From t In grouping_causa_di_info_aggiuntive
+                                                                      Where t.Partnumber = ricambio.Partnumber AndAlso t.Price = ricambio.Price AndAlso t.tempario = ricambio.tempario
+                                                                      Select t
 
                                         Dim ho_gia_inserito = False
 
-                                        For Each a1 In provnew
+                                        For Each allestimento In allestimentiDelRicambio
 
                                             Dim stesso_allestimento = From t In grouping_causa_di_info_aggiuntive
-                                                                      Where t.allestimento_OE = a1.allestimento_OE
+                                                                      Where t.allestimento_OE = allestimento.allestimento_OE
                                                                       Select t
 
                                             If stesso_allestimento IsNot Nothing AndAlso stesso_allestimento.Count = 1 Then
-                                                Dim new000 = New A4PartsEurotaxByTecdocD
-                                                new000.Grouptext = c1.Grouptext
-                                                new000.Mastertext = c1.Mastertext
-                                                new000.Partnumber = c1.Partnumber
-                                                new000.Price = c1.Price
-                                                new000.tempario = c1.tempario
-                                                new000.Side = c1.Side
-                                                new000.SubGrouptext = c1.SubGrouptext
-                                                new000.GenericArticle = c1.GenericArticle
-                                                new000.allestimento_OE = a1.allestimento_OE
-                                                new000.mostra_info_aggiuntive = True
-                                                lista_dei_nodi_per_mostra_info_aggiuntive.Add(new000)
+                                                Dim nuovaRiga = New A4PartsEurotaxByTecdocD
+                                                nuovaRiga.Grouptext = ricambio.Grouptext
+                                                nuovaRiga.Mastertext = ricambio.Mastertext
+                                                nuovaRiga.Partnumber = ricambio.Partnumber
+                                                nuovaRiga.Price = ricambio.Price
+                                                nuovaRiga.tempario = ricambio.tempario
+                                                nuovaRiga.Side = ricambio.Side
+                                                nuovaRiga.SubGrouptext = ricambio.SubGrouptext
+                                                nuovaRiga.GenericArticle = ricambio.GenericArticle
+                                                nuovaRiga.allestimento_OE = allestimento.allestimento_OE
+                                                nuovaRiga.mostra_info_aggiuntive = True
+                                                lista_dei_nodi_per_mostra_info_aggiuntive.Add(nuovaRiga)
                                                 ho_gia_inserito = True
                                                 Exit For
                                             End If
                                         Next
                                         If ho_gia_inserito = False Then
-                                            Dim new000 = New A4PartsEurotaxByTecdocD
-                                            new000.Grouptext = c1.Grouptext
-                                            new000.Mastertext = c1.Mastertext
-                                            new000.Partnumber = c1.Partnumber
-                                            new000.Price = c1.Price
-                                            new000.tempario = c1.tempario
-                                            new000.Side = c1.Side
-                                            new000.SubGrouptext = c1.SubGrouptext
-                                            new000.GenericArticle = c1.GenericArticle
-                                            new000.allestimento_OE = provnew(0).allestimento_OE
-                                            new000.mostra_info_aggiuntive = True
-                                            lista_dei_nodi_per_mostra_info_aggiuntive.Add(new000)
+                                            Dim nuovaRiga = New A4PartsEurotaxByTecdocD
+                                            nuovaRiga.Grouptext = ricambio.Grouptext
+                                            nuovaRiga.Mastertext = ricambio.Mastertext
+                                            nuovaRiga.Partnumber = ricambio.Partnumber
+                                            nuovaRiga.Price = ricambio.Price
+                                            nuovaRiga.tempario = ricambio.tempario
+                                            nuovaRiga.Side = ricambio.Side
+                                            nuovaRiga.SubGrouptext = ricambio.SubGrouptext
+                                            nuovaRiga.GenericArticle = ricambio.GenericArticle
+                                            nuovaRiga.allestimento_OE = allestimentiDelRicambio(0).allestimento_OE
+                                            nuovaRiga.mostra_info_aggiuntive = True
+                                            lista_dei_nodi_per_mostra_info_aggiuntive.Add(nuovaRiga)
                                             ho_gia_fatto_volte += 1
                                         End If
                                     Next
@@ -377,7 +377,7 @@ Partial Public Class dllDomainService
 
                                     ' Otherwise the list that needed fewer fallback rows is
                                     ' added. A tie favours the period list.
-                                    If c_ho_aggiunto_in_noduplicat_dictonary <= ho_gia_fatto_volte Then
+                                    If c_ho_aggiunto_in_noduplicate_list <= ho_gia_fatto_volte Then
                                         '' è buono
                                         lista_articoliOE_ricambi.AddRange(datiNoDoppioniContaLISTATUTTA)
                                     Else
@@ -412,13 +412,13 @@ Partial Public Class dllDomainService
                             ' With only one pair, its time is used even when it is not
                             ' principal. With several pairs, only the principal ones are kept.
                             If groupingalfieri.Count = 1 Then
-                                Dim myserver() As String = {groupingalfieri(0).GenericArticle, groupingalfieri(0).tempario}
-                                listaGenericarticleTempi.Add(myserver)
+                                Dim tempoArticolo() As String = {groupingalfieri(0).GenericArticle, groupingalfieri(0).tempario}
+                                listaGenericarticleTempi.Add(tempoArticolo)
                             Else
                                 For Each g In groupingalfieri
                                     If g.principale Then
-                                        Dim myserver() As String = {g.GenericArticle, g.tempario}
-                                        listaGenericarticleTempi.Add(myserver)
+                                        Dim tempoArticolo() As String = {g.GenericArticle, g.tempario}
+                                        listaGenericarticleTempi.Add(tempoArticolo)
                                     End If
                                 Next
                             End If
