@@ -43,10 +43,10 @@ Partial Public Class dllDomainService
             ' Every call on tds in this class is preceded by checkservice(ul). Keep that order
             ' when adding calls.
             checkservice(ul)
-            Dim imgDocumentIds2 As List(Of A4ArticlesIds) = tds.GetArticleIdsWithState(paramAssIds)
+            Dim articleIds As List(Of A4ArticlesIds) = tds.GetArticleIdsWithState(paramAssIds)
 
-            If imgDocumentIds2 IsNot Nothing AndAlso imgDocumentIds2.Count > 0 Then
-                Dim iTot = imgDocumentIds2.Count
+            If articleIds IsNot Nothing AndAlso articleIds.Count > 0 Then
+                Dim iTot = articleIds.Count
                 Dim iCicli As Integer = CInt(Math.Floor(iTot / 25))
 
                 ' The loop runs floor(iTot/25)+1 times with an inclusive upper bound. For 60 ids
@@ -63,7 +63,7 @@ Partial Public Class dllDomainService
                         mycount = ((iC + 1) * 25)
                     End If
 
-                    Dim listaId As List(Of A4ArticlesIds) = imgDocumentIds2.GetRange(myIndex, mycount - myIndex)
+                    Dim listaId As List(Of A4ArticlesIds) = articleIds.GetRange(myIndex, mycount - myIndex)
 
                     ' Only non-empty batches go on, so aggiungiGruppo can read lIds(0) without
                     ' checking.

@@ -8,7 +8,7 @@ Imports A4Library
 Partial Public Class dllDomainService
     Inherits DomainService
 
-#Region "Metheods"
+#Region "Methods"
 
 #Region "dll tecdoc a4"
 

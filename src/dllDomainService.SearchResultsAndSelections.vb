@@ -103,11 +103,11 @@ Partial Public Class dllDomainService
                     If thumbnails IsNot Nothing AndAlso thumbnails.Count > 0 Then
                         sThumb = String.Format(sDocsFromTecdoc, thumbnails(0).ThumbDocId, "1")
                     End If
-                    Dim pRed As String = "0,00"
+                    Dim sPrezzo As String = "0,00"
                     If Not artItem.DirectArticle.PriceA4A = "" Then
-                        pRed = CDbl(artItem.DirectArticle.PriceA4A).ToString("##,##0.00")
+                        sPrezzo = CDbl(artItem.DirectArticle.PriceA4A).ToString("##,##0.00")
                     End If
-                    Dim vPar As New P_RicambiDGItem(getImgPartBrand(t01Prevalente.BrandNo, sPathImages, sImgForn), t01Prevalente.BrandName, CStr(t01Prevalente.BrandNo), t01Prevalente.GenericArticleId, False, artItem.DirectArticle.ArticleStateName, articleState, sThumb, specificaArticolo, pRed, temparioPass, t01Prevalente.ArticleName, t01Prevalente.ArticleId, t01Prevalente.ArticleNo, False)
+                    Dim vPar As New P_RicambiDGItem(getImgPartBrand(t01Prevalente.BrandNo, sPathImages, sImgForn), t01Prevalente.BrandName, CStr(t01Prevalente.BrandNo), t01Prevalente.GenericArticleId, False, artItem.DirectArticle.ArticleStateName, articleState, sThumb, specificaArticolo, sPrezzo, temparioPass, t01Prevalente.ArticleName, t01Prevalente.ArticleId, t01Prevalente.ArticleNo, False)
 
                     lDefinitiva.Add(vPar)
 

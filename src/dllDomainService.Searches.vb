@@ -160,11 +160,11 @@ Partial Public Class dllDomainService
             oParameters.SearchExact = False
             oParameters.SortType = 1
             checkservice(ul)
-            Dim aArtcileSearch As List(Of A4ArticleDirectSearchAll) = tds.GetArticleDirectSearchAllNumbersWithState(oParameters)
+            Dim aArticleSearch As List(Of A4ArticleDirectSearchAll) = tds.GetArticleDirectSearchAllNumbersWithState(oParameters)
 
             ' Unlike the component, accessory and comparable searches, this passes the search
             ' result to caricaDati even when it is Nothing or empty.
-            caricaDati(aArtcileSearch, objRis, temparioPass, articleStates, sDocsFromTecdoc, sPathImages, sImgForn, ul)
+            caricaDati(aArticleSearch, objRis, temparioPass, articleStates, sDocsFromTecdoc, sPathImages, sImgForn, ul)
 
         Catch ex As Exception
 
@@ -350,14 +350,14 @@ Partial Public Class dllDomainService
             oParameters.SearchExact = False
             oParameters.SortType = 1
             checkservice(ul)
-            Dim aArtcileSearch As List(Of A4ArticleDirectSearchAll) = tds.GetArticleDirectSearchAllNumbersWithState(oParameters)
+            Dim aArticleSearch As List(Of A4ArticleDirectSearchAll) = tds.GetArticleDirectSearchAllNumbersWithState(oParameters)
 
 
-            If Not (aArtcileSearch Is Nothing) AndAlso aArtcileSearch.Count > 0 Then
+            If Not (aArticleSearch Is Nothing) AndAlso aArticleSearch.Count > 0 Then
                 Dim aTemp As New List(Of A4ArticleDirectSearchAll)
                 ' Keeps only hits with the same generic article as the part being compared, so the
                 ' comparables are parts of the same kind.
-                aTemp.AddRange(From a As A4ArticleDirectSearchAll In aArtcileSearch Where a.GenericArticleId = lGenericArticleId Select a)
+                aTemp.AddRange(From a As A4ArticleDirectSearchAll In aArticleSearch Where a.GenericArticleId = lGenericArticleId Select a)
 
                 If Not (aTemp Is Nothing) AndAlso aTemp.Count > 0 Then
                     caricaDati(aTemp, objRis, temparioPass, articleStates, sDocsFromTecdoc, sPathImages, sImgForn, ul)
@@ -449,22 +449,22 @@ Partial Public Class dllDomainService
             oParameters.SearchExact = False
 
             checkservice(ul)
-            Dim LArticles As List(Of A4MotorsByCarTypeManuIdTerm) = tds.GetMotorsByCarTypeManuIdTerm2(oParameters)
+            Dim lMotori As List(Of A4MotorsByCarTypeManuIdTerm) = tds.GetMotorsByCarTypeManuIdTerm2(oParameters)
 
             ' No match gives "Nessun risultato trovato!" and only errors give "Servizio non
             ' disponibile!", so the client can tell the two apart.
-            If (LArticles Is Nothing) OrElse LArticles.Count = 0 Then
+            If (lMotori Is Nothing) OrElse lMotori.Count = 0 Then
                 myRis.messaggio = "Nessun risultato trovato!"
             Else
                 ' With exactly one matching motor, its vehicles are loaded at once and replace
                 ' myRis entirely, including the message. With several, the motor codes are
                 ' returned for the user to choose from.
-                If LArticles.Count = 1 Then
+                If lMotori.Count = 1 Then
                     ' scelgo il veicolo
-                    myRis = GetCodiciMotore2(sCarType, LArticles.Item(0).MotorId, ul)
+                    myRis = GetCodiciMotore2(sCarType, lMotori.Item(0).MotorId, ul)
                 Else
                     ' popolo lista codici motore
-                    myRis.listaCodiciMotore = LArticles
+                    myRis.listaCodiciMotore = lMotori
                 End If
             End If
         Catch ex As Exception
@@ -494,10 +494,10 @@ Partial Public Class dllDomainService
             oParameters.MotorId = lMotorID
 
             checkservice(ul)
-            Dim LArticles As List(Of A4VehicleIdsByMotor2) = tds.GetVehicleIdsByMotor2(oParameters)
+            Dim lVeicoli As List(Of A4VehicleIdsByMotor2) = tds.GetVehicleIdsByMotor2(oParameters)
 
 
-            If (LArticles Is Nothing) OrElse LArticles.Count = 0 Then
+            If (lVeicoli Is Nothing) OrElse lVeicoli.Count = 0 Then
                 myRis.messaggio = "Nessun risultato trovato!"
             Else
 
@@ -505,8 +505,8 @@ Partial Public Class dllDomainService
                 ' with a spare slot. With 3 vehicles it reaches 4 slots.
                 Dim aIdsCar(0) As Integer?
                 Dim i = 0
-                For Each oArt As A4VehicleIdsByMotor2 In LArticles
-                    aIdsCar(i) = oArt.CarId
+                For Each oVeicolo As A4VehicleIdsByMotor2 In lVeicoli
+                    aIdsCar(i) = oVeicolo.CarId
                     i = i + 1
                     ReDim Preserve aIdsCar(i)
                 Next
@@ -580,11 +580,11 @@ Partial Public Class dllDomainService
                 ParamRicercaVeicoli.Wheelbases = False
 
                 checkservice(ul)
-                Dim LArticles As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(ParamRicercaVeicoli)
+                Dim lVeicoli As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(ParamRicercaVeicoli)
 
-                If Not (LArticles Is Nothing) AndAlso LArticles.Count > 0 Then
+                If Not (lVeicoli Is Nothing) AndAlso lVeicoli.Count > 0 Then
                     ' Only the first vehicle returned is used.
-                    myRis.veicoloAM = LArticles.Item(0)
+                    myRis.veicoloAM = lVeicoli.Item(0)
 
                 End If
 
@@ -668,13 +668,13 @@ Partial Public Class dllDomainService
             ParamRicercaVeicoli.Wheelbases = False
 
             checkservice(ul)
-            Dim LArticles As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(ParamRicercaVeicoli)
+            Dim lVeicoli As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(ParamRicercaVeicoli)
 
 
             ' A Nothing or empty result adds nothing, and the group is silently missing from the
             ' output.
-            If Not (LArticles Is Nothing) AndAlso LArticles.Count > 0 Then
-                l.AddRange(LArticles)
+            If Not (lVeicoli Is Nothing) AndAlso lVeicoli.Count > 0 Then
+                l.AddRange(lVeicoli)
             End If
         Catch ex As Exception
 

@@ -230,7 +230,7 @@ Partial Public Class dllDomainService
 
     <Invoke(HasSideEffects:=True)>
     Public Function GetResourcesList(ByVal ul As utente_loggato) As Dictionary(Of String, String)
-        Dim reshtml As Dictionary(Of String, String) = New Dictionary(Of String, String)
+        Dim res As Dictionary(Of String, String) = New Dictionary(Of String, String)
 
         Try
             Dim path As String = ""
@@ -239,25 +239,25 @@ Partial Public Class dllDomainService
             path = path.Remove(path.LastIndexOf(IO.Path.DirectorySeparatorChar & "Services"), 9)
             Dim diImmagini As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path & "\Immagini")
             For Each fi As System.IO.FileInfo In diImmagini.GetFiles()
-                reshtml.Add(fi.Name, "Immagini")
+                res.Add(fi.Name, "Immagini")
             Next
             Dim diImmMenuAlbero As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path & "\ImgAlbero")
             For Each fi As System.IO.FileInfo In diImmMenuAlbero.GetFiles()
-                reshtml.Add(fi.Name, "ImgAlbero")
+                res.Add(fi.Name, "ImgAlbero")
             Next
             Dim diImmFornitoriAM As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path & "\ImgFornAM")
             For Each fi As System.IO.FileInfo In diImmFornitoriAM.GetFiles()
-                reshtml.Add(fi.Name, "ImgFornAM")
+                res.Add(fi.Name, "ImgFornAM")
             Next
         Catch ex As Exception
 
         End Try
-        Return reshtml
+        Return res
     End Function
 
     <Invoke(HasSideEffects:=True)>
     Public Function GetMarche(ByVal carTypePass As String, ByVal ul As utente_loggato) As Dictionary(Of Long, String)
-        Dim reshtml As Dictionary(Of Long, String) = Nothing
+        Dim res As Dictionary(Of Long, String) = Nothing
         Try
             Dim pvm3 As A4Library.ParamVehicleManufacturers3 = New A4Library.ParamVehicleManufacturers3()
             pvm3.LinkingTargetType = carTypePass
@@ -267,19 +267,19 @@ Partial Public Class dllDomainService
             pvm3.FavouredList = _FavouredList
             checkservice(ul)
 
-            reshtml = tds.GetManufacturers(pvm3)
-            Return reshtml
+            res = tds.GetManufacturers(pvm3)
+            Return res
 
         Catch ex As Exception
 
         End Try
 
-        Return reshtml
+        Return res
     End Function
 
     <Invoke(HasSideEffects:=True)>
     Public Function GetModelli(ByVal carTypePass As String, ByVal ManuIdPass As Integer, ByVal ul As utente_loggato) As List(Of A4Library.A4VehicleModels)
-        Dim reshtml As List(Of A4Library.A4VehicleModels) = Nothing
+        Dim res As List(Of A4Library.A4VehicleModels) = Nothing
         Try
             Dim vms As A4Library.ParamVehicleModels3 = New A4Library.ParamVehicleModels3()
             vms.LinkingTargetType = carTypePass
@@ -290,12 +290,12 @@ Partial Public Class dllDomainService
             vms.ManuId = ManuIdPass
             checkservice(ul)
 
-            reshtml = tds.GetVehicleModels3(vms)
+            res = tds.GetVehicleModels3(vms)
 
         Catch ex As Exception
 
         End Try
-        Return reshtml
+        Return res
     End Function
 
     <Invoke(HasSideEffects:=True)>
@@ -320,7 +320,7 @@ Partial Public Class dllDomainService
     End Function
 
     Private Function get25vehicles(ByVal CarIds() As Integer?) As List(Of A4Library.A4VehiclesByIds)
-        Dim reshtml As List(Of A4Library.A4VehiclesByIds) = New List(Of A4Library.A4VehiclesByIds)
+        Dim res As List(Of A4Library.A4VehiclesByIds) = New List(Of A4Library.A4VehiclesByIds)
         Try
 
             Dim pvbi3 As A4Library.ParamVehicleByIds2 = New A4Library.ParamVehicleByIds2()
@@ -330,18 +330,18 @@ Partial Public Class dllDomainService
 
             Dim resv3 As List(Of A4Library.A4VehiclesByIds) = tds.GetVehicleByIds3(pvbi3)
             If resv3 IsNot Nothing AndAlso resv3.Count > 0 Then
-                reshtml.AddRange(resv3)
+                res.AddRange(resv3)
             End If
         Catch ex As Exception
 
         End Try
-        Return reshtml
+        Return res
 
     End Function
     <Invoke(HasSideEffects:=True)>
     Public Function GetMacroCategorie(ByVal carIdPass As String, ByVal ul As utente_loggato) As macroCategorie
-        Dim reshtml As macroCategorie = New macroCategorie()
-        reshtml.listaCategorie = New List(Of A4LinkedChildNodesAllLinkingTargetD)()
+        Dim res As macroCategorie = New macroCategorie()
+        res.listaCategorie = New List(Of A4LinkedChildNodesAllLinkingTargetD)()
         Try
             Dim pcna As New A4Library.ParamLinkedChildNodesAllLink
             pcna.LinkingTargetId = CLng(carIdPass)
@@ -352,20 +352,20 @@ Partial Public Class dllDomainService
             Dim resC As List(Of A4Library.A4LinkedChildNodesAllLinkingTarget) = tds.GetLinkedChildNodesAllLinkingTarget2(pcna)
             If (resC) IsNot Nothing AndAlso resC.Count > 0 Then
                 For Each c As A4Library.A4LinkedChildNodesAllLinkingTarget In resC
-                    reshtml.listaCategorie.Add(New A4LinkedChildNodesAllLinkingTargetD(c))
+                    res.listaCategorie.Add(New A4LinkedChildNodesAllLinkingTargetD(c))
                 Next
             End If
-            reshtml.datiEurotax = A4Library.A4TecdocService2.GetRepairTimesAndNatCodes(carIdPass.ToString())
+            res.datiEurotax = A4Library.A4TecdocService2.GetRepairTimesAndNatCodes(carIdPass.ToString())
         Catch ex As Exception
 
         End Try
-        Return reshtml
+        Return res
 
     End Function
 
     <Invoke(HasSideEffects:=True)>
     Public Function GetCategorie(ByVal carIdPass As String, ByVal assemblyGroupNodeIdPass As Int64, ByVal ul As utente_loggato) As List(Of A4LinkedChildNodesAllLinkingTargetD)
-        Dim reshtml As List(Of A4LinkedChildNodesAllLinkingTargetD) = New List(Of A4LinkedChildNodesAllLinkingTargetD)()
+        Dim res As List(Of A4LinkedChildNodesAllLinkingTargetD) = New List(Of A4LinkedChildNodesAllLinkingTargetD)()
         Try
             Dim pcna As New A4Library.ParamLinkedChildNodesAllLink
             pcna.LinkingTargetId = CLng(carIdPass)
@@ -376,13 +376,13 @@ Partial Public Class dllDomainService
             Dim resC As List(Of A4Library.A4LinkedChildNodesAllLinkingTarget) = tds.GetLinkedChildNodesAllLinkingTarget2(pcna)
             If (resC) IsNot Nothing AndAlso resC.Count > 0 Then
                 For Each c As A4Library.A4LinkedChildNodesAllLinkingTarget In resC
-                    reshtml.Add(New A4LinkedChildNodesAllLinkingTargetD(c))
+                    res.Add(New A4LinkedChildNodesAllLinkingTargetD(c))
                 Next
             End If
         Catch ex As Exception
 
         End Try
-        Return reshtml
+        Return res
 
     End Function
 

@@ -1,6 +1,6 @@
 Public Module utenti_loggati
 Public lista_utenti_loggati As New List(Of utente_loggato)
-' clearOlds elimina eventuali elementi meno recetti della lista "utenti_loggati"/"veicoli_selezionati"/"articoli_selezionati" che hanno lo userinfo passato per parametro
+' clearOlds elimina eventuali elementi meno recenti della lista "utenti_loggati"/"veicoli_selezionati"/"articoli_selezionati" che hanno lo userinfo passato per parametro
 Public Sub clearOlds(ByVal userinfo As String, ByVal alsoListaUtenti As Boolean, ByVal alsoListaVeicoli As Boolean, ByVal alsoListaArticoli As Boolean)
  Try
   If alsoListaUtenti Then lista_utenti_loggati.RemoveAll(Function(f) f.userinfo = userinfo)

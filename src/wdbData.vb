@@ -182,18 +182,18 @@ Public Class wdbData
   Dim IV() As Byte = Derivation.GetBytes(Convert.ToInt32((IVsize / 8)))
   Dim inArray As Byte() = Encoding.Default.GetBytes(xmlUserInfo)
 
-  Using rijndaelMananaged As New RijndaelManaged()
-   rijndaelMananaged.BlockSize = IVsize
-   rijndaelMananaged.KeySize = AESbit
-   rijndaelMananaged.Padding = PaddingMode.PKCS7
-   rijndaelMananaged.Mode = CipherMode.CBC
-   rijndaelMananaged.IV = IV
-   rijndaelMananaged.Key = key
-   Return rijndaelMananaged.CreateEncryptor().TransformFinalBlock(inArray, 0, inArray.Length)
+  Using rijndaelManaged As New RijndaelManaged()
+   rijndaelManaged.BlockSize = IVsize
+   rijndaelManaged.KeySize = AESbit
+   rijndaelManaged.Padding = PaddingMode.PKCS7
+   rijndaelManaged.Mode = CipherMode.CBC
+   rijndaelManaged.IV = IV
+   rijndaelManaged.Key = key
+   Return rijndaelManaged.CreateEncryptor().TransformFinalBlock(inArray, 0, inArray.Length)
   End Using
  End Function
 
- Private Shared Function AESDecrypt(ByVal guidAppKey As String, ByVal encripted As Byte(), Optional ByVal clientSide As Boolean = True) As String
+ Private Shared Function AESDecrypt(ByVal guidAppKey As String, ByVal encrypted As Byte(), Optional ByVal clientSide As Boolean = True) As String
 
   Const PREFIX As String = "RALVARIA-WDB-"
   Dim UTCdate As DateTime = DateTime.UtcNow
@@ -213,14 +213,14 @@ Public Class wdbData
   Dim key() As Byte = Derivation.GetBytes(Convert.ToInt32((AESbit / 8)))
   Dim IV() As Byte = Derivation.GetBytes(Convert.ToInt32((IVsize / 8)))
 
-  Using rijndaelMananaged As New RijndaelManaged()
-   rijndaelMananaged.BlockSize = IVsize
-   rijndaelMananaged.KeySize = AESbit
-   rijndaelMananaged.Padding = PaddingMode.PKCS7
-   rijndaelMananaged.Mode = CipherMode.CBC
-   rijndaelMananaged.IV = IV
-   rijndaelMananaged.Key = key
-   Dim l_decriptato() As Byte = rijndaelMananaged.CreateDecryptor().TransformFinalBlock(encripted, 0, encripted.Length)
+  Using rijndaelManaged As New RijndaelManaged()
+   rijndaelManaged.BlockSize = IVsize
+   rijndaelManaged.KeySize = AESbit
+   rijndaelManaged.Padding = PaddingMode.PKCS7
+   rijndaelManaged.Mode = CipherMode.CBC
+   rijndaelManaged.IV = IV
+   rijndaelManaged.Key = key
+   Dim l_decriptato() As Byte = rijndaelManaged.CreateDecryptor().TransformFinalBlock(encrypted, 0, encrypted.Length)
    Dim s_decriptata As String = System.Text.Encoding.Default.GetString(l_decriptato)
    Return s_decriptata
   End Using
