@@ -81,7 +81,6 @@ Partial Public Class dllDomainService
 
             End If
         Catch ex As Exception
-            Dim sDummy As String = ""
         End Try
 
         ' Any exception, including a failed CInt or CLng on the string arguments, ends the work

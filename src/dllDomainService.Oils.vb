@@ -134,9 +134,9 @@ Partial Public Class dllDomainService
         ' When bDoppioAcea is True, the stored Old pair is used, and then cleared so it is
         ' reused only once.
         If Not bDoppioAcea Then
-            xeAllOli.Add(New XElement(<wdbOlio id="2.0020" value1="" value2=<%= sAcea %> value3=<%= sViscosita %> value4=<%= sSpecifica %>></wdbOlio>))
+            xeAllOli.Add(<wdbOlio id="2.0020" value1="" value2=<%= sAcea %> value3=<%= sViscosita %> value4=<%= sSpecifica %>></wdbOlio>)
         Else
-            xeAllOli.Add(New XElement(<wdbOlio id="2.0020" value1="" value2=<%= sAcea %> value3=<%= sViscositaOld %> value4=<%= sSpecificaOld %>></wdbOlio>))
+            xeAllOli.Add(<wdbOlio id="2.0020" value1="" value2=<%= sAcea %> value3=<%= sViscositaOld %> value4=<%= sSpecificaOld %>></wdbOlio>)
 
         End If
         If Not bDoppioAcea Then

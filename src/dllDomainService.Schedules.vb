@@ -33,7 +33,7 @@ Partial Public Class dllDomainService
                 'controllo che abbia ricambi e effettuo una nuova query
                 'l'estrazione non legge le righe della gestione tagliandi
                 Dim xeTagAllDataWithAttribute As XElement = XElement.Parse(wdbData.APICall(String.Format("car/{0}/doctag.ado", xeWdbParameters(0).@wdbCarId)))
-                Dim xeTagAllData = XElement.Parse(wdbData.APICall(String.Format(String.Format("car/{0}/tagdata.ado", xeWdbParameters(0).@wdbCarId))))
+                Dim xeTagAllData = XElement.Parse(wdbData.APICall(String.Format("car/{0}/tagdata.ado", xeWdbParameters(0).@wdbCarId)))
                 'verifico se ha ricambi
                 Dim xeGestioneTagAllData = xeTagAllData.Descendants("table").Where(Function(f) f.@Table = "TAGLIANDO2").Elements("row")
 
@@ -135,7 +135,7 @@ Partial Public Class dllDomainService
                     Case "#"
 
                         'controllo se il tagliando ha ricambi
-                        Dim xeTagAllDataWithAttribute As XElement = XElement.Parse(wdbData.APICall(String.Format(String.Format("car/{0}/doctag/{1}.ado", xeWdbParameters(0).@wdbCarId, sLinkId))))
+                        Dim xeTagAllDataWithAttribute As XElement = XElement.Parse(wdbData.APICall(String.Format("car/{0}/doctag/{1}.ado", xeWdbParameters(0).@wdbCarId, sLinkId)))
                         Dim xeGestioneTagAllData = xeTagAllDataWithAttribute.Descendants("table").Where(Function(f) f.@Table = "TAGLIANDO2").Elements("row")
                         ' CBool throws on a missing or non-Boolean enabled, which leaves haRicambi
                         ' at its default.
@@ -151,9 +151,8 @@ Partial Public Class dllDomainService
                         .xeVerifiche = Me.convertItemToString(wdbData.xeVerifiche)
 
                         For Each it In wdbData.xeCrossGA_WDB_Code
-                            .xeCrossGA_WDB_Code.Add(New XElement(
-                                                    <xeGA_WDB_Code GA=<%= it.GA %> WDBCode=<%= it.WDBCode %> WDBDescription=<%= it.WDB_CROSS_DESCR %>/>
-                                                     ).ToString
+                            .xeCrossGA_WDB_Code.Add(
+                                                    <xeGA_WDB_Code GA=<%= it.GA %> WDBCode=<%= it.WDBCode %> WDBDescription=<%= it.WDB_CROSS_DESCR %>/>.ToString
                                                     )
                         Next
                 End Select

@@ -157,7 +157,7 @@ Partial Public Class dllDomainService
                 Dim sDescrizioniAggiuntive As New List(Of String)
                 Dim descrizioneAggiuntiva As String = xeX.Element("descrizioneAggiuntiva").Value.Trim()
                 If descrizioneAggiuntiva <> Nothing Then
-                    Dim descrizioniAggiuntive_str As String() = descrizioneAggiuntiva.Split(Convert.ToChar(";"))
+                    Dim descrizioniAggiuntive_str As String() = descrizioneAggiuntiva.Split(";"c)
                     For Each s As String In descrizioniAggiuntive_str
                         sDescrizioniAggiuntive.Add(s.Trim())
                     Next

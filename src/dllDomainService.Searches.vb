@@ -438,12 +438,11 @@ Partial Public Class dllDomainService
 
         Try
 
-            Dim bCountryGroupFlag As Boolean = False
 
             Dim oParameters As ParamMotorsByCarTypeManuIdTerm = New ParamMotorsByCarTypeManuIdTerm()
             oParameters.CarType = sCarType
             oParameters.CountriesCarSelection = sCountriesCarSelection
-            oParameters.CountryGroupFlag = bCountryGroupFlag
+            oParameters.CountryGroupFlag = _CountryGroupFlag
             oParameters.ManuId = lManuID
             oParameters.MotorCode = sCerca
             oParameters.SearchExact = False
@@ -489,8 +488,8 @@ Partial Public Class dllDomainService
             oParameters.CarType = sCarType
             ' The country is fixed here, whatever country selection the caller of GetCodiciMotore
             ' passed.
-            oParameters.CountriesCarSelection = "IT"
-            oParameters.CountryGroupFlag = False
+            oParameters.CountriesCarSelection = _CountriesCarSelection
+            oParameters.CountryGroupFlag = _CountryGroupFlag
             oParameters.MotorId = lMotorID
 
             checkservice(ul)
@@ -518,8 +517,8 @@ Partial Public Class dllDomainService
                 ParamRicercaVeicoli.Axles = False
                 ParamRicercaVeicoli.Cabs = False
                 ParamRicercaVeicoli.CarIds = aIdsCar
-                ParamRicercaVeicoli.CountryGroupFlag = False
-                ParamRicercaVeicoli.CountryUserSetting = "IT"
+                ParamRicercaVeicoli.CountryGroupFlag = _CountryGroupFlag
+                ParamRicercaVeicoli.CountryUserSetting = _CountryUserSetting
                 ParamRicercaVeicoli.MotorCodes = True
                 ParamRicercaVeicoli.SecondaryTypes = False
                 ParamRicercaVeicoli.VehicleDetails2 = True
@@ -551,8 +550,8 @@ Partial Public Class dllDomainService
                 ' ORIGINALI *******************************************************************
 
                 Dim myParameters As A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel = New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel()
-                myParameters.MakeCode = lManuId.ToString
-                myParameters.ModelCode = lModId.ToString
+                myParameters.MakeCode = lManuId
+                myParameters.ModelCode = lModId
                 Dim model_types() As net.belrelix.functions.A4EurotaxModelType = Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(myParameters)
 
                 If Not (model_types Is Nothing) AndAlso Enumerable.Count(model_types) > 0 Then
@@ -571,8 +570,8 @@ Partial Public Class dllDomainService
                 ' CInt throws on a non-numeric id. The error is swallowed and veicoloAM stays
                 ' unset.
                 ParamRicercaVeicoli.CarIds = New Integer?() {CInt(lCarId)}
-                ParamRicercaVeicoli.CountryGroupFlag = False
-                ParamRicercaVeicoli.CountryUserSetting = "IT"
+                ParamRicercaVeicoli.CountryGroupFlag = _CountryGroupFlag
+                ParamRicercaVeicoli.CountryUserSetting = _CountryUserSetting
                 ParamRicercaVeicoli.MotorCodes = True
                 ParamRicercaVeicoli.SecondaryTypes = False
                 ParamRicercaVeicoli.VehicleDetails2 = True
@@ -659,8 +658,8 @@ Partial Public Class dllDomainService
             ParamRicercaVeicoli.Axles = False
             ParamRicercaVeicoli.Cabs = False
             ParamRicercaVeicoli.CarIds = If(lCarIds Is Nothing, Nothing, lCarIds.Select(Function(id) New Integer?(CInt(id))).ToArray())
-            ParamRicercaVeicoli.CountryGroupFlag = False
-            ParamRicercaVeicoli.CountryUserSetting = "IT"
+            ParamRicercaVeicoli.CountryGroupFlag = _CountryGroupFlag
+            ParamRicercaVeicoli.CountryUserSetting = _CountryUserSetting
             ParamRicercaVeicoli.MotorCodes = True
             ParamRicercaVeicoli.SecondaryTypes = False
             ParamRicercaVeicoli.VehicleDetails2 = True

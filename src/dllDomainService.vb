@@ -26,7 +26,7 @@ Partial Public Class dllDomainService
                 Dim AF As AbsoluteFunctions = New AbsoluteFunctions()
                 Dim ui As String = ul.userinfo
                 If ui.Contains("@") Then
-                    ui = ui.Split(Convert.ToChar("@"))(0)
+                    ui = ui.Split("@"c)(0)
                 End If
                 Dim ABI() As AbsoluteBrandInfo
                 ABI = AF.GetAbsoluteBrandsWithPartnerSetting(ui)
@@ -47,7 +47,7 @@ Partial Public Class dllDomainService
         Try
             Dim ss As String = sUser
             If ss.Contains("@") Then
-                ss = ss.Split(Convert.ToChar("@"))(0)
+                ss = ss.Split("@"c)(0)
                 Dim ver As String = "1.0.0.0"
                 Dim aut As net.belrelix.AbsoluteSecurity.AbsoluteUserAuthenticated = Nothing
                 bRis = A4Library.A4TecdocService2.AddAbsoluteUser(ss, sPassword, ver, aut)
@@ -66,7 +66,7 @@ Partial Public Class dllDomainService
         Try
             Dim ss As String = sUser
             If ss.Contains("@") Then
-                ss = ss.Split(Convert.ToChar("@"))(0)
+                ss = ss.Split("@"c)(0)
                 Dim ver As String = "1.0.0.0"
                 Dim aut As net.belrelix.AbsoluteSecurity.AbsoluteUserAuthenticated = Nothing
                 bRis = A4Library.A4TecdocService2.AddAbsoluteUserAddictional(ss, sPassword, ver, aut, sUserAdditional)
@@ -355,7 +355,7 @@ Partial Public Class dllDomainService
                     res.listaCategorie.Add(New A4LinkedChildNodesAllLinkingTargetD(c))
                 Next
             End If
-            res.datiEurotax = A4Library.A4TecdocService2.GetRepairTimesAndNatCodes(carIdPass.ToString())
+            res.datiEurotax = A4Library.A4TecdocService2.GetRepairTimesAndNatCodes(carIdPass)
         Catch ex As Exception
 
         End Try

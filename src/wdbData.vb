@@ -87,11 +87,11 @@ Public Class wdbData
   Return sb.ToString()
  End Function
 
- Private Shared Function BIN(h As [String]) As Byte()
+ Private Shared Function BIN(h As String) As Byte()
 
-  Dim b As Byte() = New Byte(CInt(Math.Truncate(h.Length / 2) - 1)) {}
+  Dim b As Byte() = New Byte(h.Length \ 2 - 1) {}
   For i As Integer = 0 To h.Length - 1 Step 2
-   b(CInt(i / 2)) = Convert.ToByte(h.Substring(i, 2), 16)
+   b(i \ 2) = Convert.ToByte(h.Substring(i, 2), 16)
   Next
   Return b
  End Function
@@ -162,7 +162,6 @@ Public Class wdbData
  Private Shared Function AESCrypt(ByVal guidAppKey As String, ByVal xmlUserInfo As String, Optional ByVal clientSide As Boolean = True) As Byte()
 
   ' Genera la chiave a partire dalla ParentID e comune a tutte le chiamate (la THIS).
-  Const PREFIX As String = "RALVARIA-WDB-"
   Dim UTCdate As DateTime = DateTime.UtcNow
 
   Dim Password As String = HEX(New Guid(guidAppKey).ToByteArray)
@@ -178,8 +177,8 @@ Public Class wdbData
   ' generazione secondo RFC 2898
   Dim Derivation As New Rfc2898DeriveBytes(Password, salt, 1000 + UTCdate.DayOfYear)
   ' ad ogni giorno esce un hash diverso grazie ad un passo in piu' riferita ad un valore del passato
-  Dim key() As Byte = Derivation.GetBytes(Convert.ToInt32((AESbit / 8)))
-  Dim IV() As Byte = Derivation.GetBytes(Convert.ToInt32((IVsize / 8)))
+  Dim key() As Byte = Derivation.GetBytes(AESbit \ 8)
+  Dim IV() As Byte = Derivation.GetBytes(IVsize \ 8)
   Dim inArray As Byte() = Encoding.Default.GetBytes(xmlUserInfo)
 
   Using rijndaelManaged As New RijndaelManaged()
@@ -195,7 +194,6 @@ Public Class wdbData
 
  Private Shared Function AESDecrypt(ByVal guidAppKey As String, ByVal encrypted As Byte(), Optional ByVal clientSide As Boolean = True) As String
 
-  Const PREFIX As String = "RALVARIA-WDB-"
   Dim UTCdate As DateTime = DateTime.UtcNow
   Dim Password As String = HEX(New Guid(guidAppKey).ToByteArray)
 
@@ -210,8 +208,8 @@ Public Class wdbData
   ' generazione secondo RFC 2898
   Dim Derivation As New Rfc2898DeriveBytes(Password, salt, 1000 + UTCdate.DayOfYear)
   ' ad ogni giorno esce un hash diverso grazie ad un passo in piu' riferita ad un valore del passato
-  Dim key() As Byte = Derivation.GetBytes(Convert.ToInt32((AESbit / 8)))
-  Dim IV() As Byte = Derivation.GetBytes(Convert.ToInt32((IVsize / 8)))
+  Dim key() As Byte = Derivation.GetBytes(AESbit \ 8)
+  Dim IV() As Byte = Derivation.GetBytes(IVsize \ 8)
 
   Using rijndaelManaged As New RijndaelManaged()
    rijndaelManaged.BlockSize = IVsize
