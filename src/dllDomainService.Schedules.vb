@@ -151,9 +151,7 @@ Partial Public Class dllDomainService
                         .xeVerifiche = Me.convertItemToString(wdbData.xeVerifiche)
 
                         For Each it In wdbData.xeCrossGA_WDB_Code
-                            .xeCrossGA_WDB_Code.Add(
-                                                    <xeGA_WDB_Code GA=<%= it.GA %> WDBCode=<%= it.WDBCode %> WDBDescription=<%= it.WDB_CROSS_DESCR %>/>.ToString
-                                                    )
+                            .xeCrossGA_WDB_Code.Add(<xeGA_WDB_Code GA=<%= it.GA %> WDBCode=<%= it.WDBCode %> WDBDescription=<%= it.WDB_CROSS_DESCR %>/>.ToString)
                         Next
                 End Select
 
